@@ -1,0 +1,44 @@
+Imports MySql.Data.MySqlClient
+
+Public Class CItemCategory
+
+    Private xID As Integer = 0
+    Public Property ID() As Integer
+        Get
+            Return xID
+        End Get
+        Set(ByVal value As Integer)
+            xID = value
+        End Set
+    End Property
+
+    Public Subsections As New ArrayList
+    Public Name As String
+    Public UpperName As String
+
+    Public Sub New(ByVal xName As String)
+        Name = xName
+        UpperName = xName.ToUpper
+    End Sub
+
+    Public Sub Save(ByVal cn As MySqlConnection, ByVal Skill As String)
+        ' ID 0 means not yet stored. Once saved, further calls do nothing.
+        If Me.ID = 0 Then
+            Dim cm As MySqlCommand
+
+            Dim tmp As New CBaseClass
+            cm = New MySqlCommand
+            cm.Connection = cn
+            cm.CommandText = "INSERT INTO craft_categories (name, skill) VALUES (?name, ?skill);"
+            cm.Parameters.Add("?name", Me.Name)
+            cm.Parameters.Add("?skill", Skill)
+            cm.ExecuteNonQuery()
+            cm.Parameters.Clear()
+            ' The new id is read back as the highest id in the table, so this relies on the insert
+            ' just made being the latest row.
+            cm.CommandText = "SELECT max(id) FROM craft_categories;"
+            xID = cm.ExecuteScalar()
+            cm.Dispose()
+        End If
+    End Sub
+End Class
