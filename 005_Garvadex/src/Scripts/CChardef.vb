@@ -43,7 +43,7 @@ Namespace Scripts
                         Dim ColorObject As Object = World.Server.GetDefnameValue(Me.Color)
 
                         If ColorObject Is Nothing Then
-                            Log(ScriptFile, 0, "Can't resolve COLOR = " & Me.Color & " on char = " & Me.BaseID)
+                            CLog.Log(ScriptFile, 0, "Can't resolve COLOR = " & Me.Color & " on char = " & Me.BaseID)
 
                         Else
                             ' The defname value is parsed as hex, so the definition must hold a
@@ -54,7 +54,7 @@ Namespace Scripts
 
 
                     Catch ex As Exception
-                        Log(ScriptFile, 0, ex.Message & " in GetAnimation() in ITEMDEF " & BaseID)
+                        CLog.Log(ScriptFile, 0, ex.Message & " in GetAnimation() in ITEMDEF " & BaseID)
                     End Try
                 End If
         End Select
@@ -64,7 +64,7 @@ Namespace Scripts
             bodyAnim = Ultima.Animations.GetAnimation(DispID, 1, 1, Hue, False)
 
         Catch ex As Exception
-            Log(ScriptFile, 0, ex.Message & " in GetAnimation() in ITEMDEF " & BaseID)
+            CLog.Log(ScriptFile, 0, ex.Message & " in GetAnimation() in ITEMDEF " & BaseID)
         End Try
 
         If bodyAnim Is Nothing Then Return Nothing

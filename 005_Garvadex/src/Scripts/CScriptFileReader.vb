@@ -81,9 +81,9 @@ Public Class CScriptFileReader
             i = i + 1
             ' The line is lowercased before the header check, so section names and the "on"
             ' keyword match in any case. The raw sIn is kept for values that keep their case.
-            sLineIn = Scripts.Common.RemoveComments(sIn.Trim.ToLower)
+            sLineIn = Common.RemoveComments(sIn.Trim.ToLower)
 
-            Dim sFirstPart As String = Scripts.Common.FirstPart(sLineIn)
+            Dim sFirstPart As String = Common.FirstPart(sLineIn)
             Dim sFirstPartLow As String = sFirstPart.ToLower
 
 
@@ -99,14 +99,14 @@ Public Class CScriptFileReader
                         ' Substring(8) skips the 8 characters of "[itemdef". For example,
                         ' "[ITEMDEF Sword]" becomes "sword". The BaseID is lowercased, while a
                         ' function name below keeps its case.
-                        itm.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
+                        itm.BaseID = Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
 
                         part = ePart.ItemDef
 
                     Case "[chardef"
                         Ch = New CChardef
                         Ch.ScriptFile = ScriptFile
-                        Ch.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
+                        Ch.BaseID = Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
                         part = ePart.CharDef
 
                     Case "[defname"
@@ -117,7 +117,7 @@ Public Class CScriptFileReader
                         part = ePart.Function
                         f.ScriptFile = ScriptFile
                         ' Unlike the other ids, the function name is not lowercased.
-                        f.Name = Scripts.Common.RemoveComments(sIn).Trim.Substring(9).Replace("]", "").Trim 'Name
+                        f.Name = Common.RemoveComments(sIn).Trim.Substring(9).Replace("]", "").Trim 'Name
                         f.lBegin = i
 
                         part = ePart.Function
@@ -157,13 +157,13 @@ Public Class CScriptFileReader
                     Case "[skillclass"
                         SkillClass = New CSkillClass(ScriptFile)
                         SkillClass.ScriptFile = ScriptFile
-                        SkillClass.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(11).Replace("]", "").Trim.ToLower
+                        SkillClass.BaseID = Common.RemoveComments(sIn).Trim.Substring(11).Replace("]", "").Trim.ToLower
                         part = ePart.SkillClass
 
                     Case "[skillmenu"
                         SkillMenu = New CSkillMenu
                         SkillMenu.ScriptFile = ScriptFile
-                        SkillMenu.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(10).Replace("]", "").Trim.ToLower
+                        SkillMenu.BaseID = Common.RemoveComments(sIn).Trim.Substring(10).Replace("]", "").Trim.ToLower
                         part = ePart.SkillMenu
 
                     Case "[typedefs]"
@@ -185,21 +185,21 @@ Public Class CScriptFileReader
                         Area = New CAreaDef
                         Area.ScriptFile = ScriptFile
                         Area.IsRoom = True
-                        Area.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
+                        Area.BaseID = Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
                         part = ePart.AreaDef
 
                     Case "[areadef"
                         Area = New CAreaDef
                         Area.ScriptFile = ScriptFile
                         Area.IsRoom = False
-                        Area.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
+                        Area.BaseID = Common.RemoveComments(sIn).Trim.Substring(8).Replace("]", "").Trim.ToLower
                         part = ePart.AreaDef
 
 
                     Case "[skill"
                         Skill = New CSkill
                         Skill.ScriptFile = ScriptFile
-                        Skill.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(7).Replace("]", "").Trim.ToLower
+                        Skill.BaseID = Common.RemoveComments(sIn).Trim.Substring(7).Replace("]", "").Trim.ToLower
                         part = ePart.Skill
 
                     Case "[spell"
@@ -214,7 +214,7 @@ Public Class CScriptFileReader
                     Case "[template"
                         Template = New CItemTemplate
                         Template.ScriptFile = ScriptFile
-                        Template.BaseID = Scripts.Common.RemoveComments(sIn).Trim.Substring(9).Replace("]", "").Trim.ToLower
+                        Template.BaseID = Common.RemoveComments(sIn).Trim.Substring(9).Replace("]", "").Trim.ToLower
                         part = ePart.Template
 
                     Case "[typedefs"
@@ -282,7 +282,7 @@ Public Class CScriptFileReader
                                 ' plus the line number.
                                 If Not (sLineIn.Trim = "") Then
                                     'Item
-                                    itm.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                                    itm.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                                 End If
                             End If
                         End If
@@ -311,7 +311,7 @@ Public Class CScriptFileReader
                         Else
                             If part = ePart.Skill Then
                                 If Not (sLineIn.Trim = "") Then
-                                    Skill.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                                    Skill.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                                 End If
                             End If
                         End If
@@ -332,7 +332,7 @@ Public Class CScriptFileReader
                         Else
                             If part = ePart.SkillClass Then
                                 If Not (sLineIn.Trim = "") Then
-                                    SkillClass.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                                    SkillClass.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                                 End If
                             End If
                         End If
@@ -353,7 +353,7 @@ Public Class CScriptFileReader
                         Else
                             If part = ePart.AreaDef Then
                                 If Not (sLineIn.Trim = "") Then
-                                    Area.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                                    Area.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                                 End If
                             End If
                         End If
@@ -374,7 +374,7 @@ Public Class CScriptFileReader
                         Else
                             If part = ePart.SkillMenu Then
                                 If Not (sLineIn.Trim = "") Then
-                                    SkillMenu.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                                    SkillMenu.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                                 End If
                             End If
                         End If
@@ -396,7 +396,7 @@ Public Class CScriptFileReader
                             If part = ePart.CharDef Then
                                 If Not (sLineIn.Trim = "") Then
                                     'Char
-                                    Ch.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                                    Ch.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                                 End If
                             End If
                         End If
@@ -409,7 +409,7 @@ Public Class CScriptFileReader
                     If part = ePart.Template Then
                         If Not (sLineIn.Trim = "") Then
                             'Template
-                            Template.r_WriteVal(Scripts.Common.RemoveComments(sIn.Trim), i)
+                            Template.r_WriteVal(Common.RemoveComments(sIn.Trim), i)
                         End If
                     End If
                 End If

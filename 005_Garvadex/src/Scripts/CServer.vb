@@ -1343,7 +1343,7 @@ Public Class CServer
         Dim canColor() As String = {"Bricoleur", "Couturier", "Forgeron", "Magicien", "Alchimiste", "Armes de Tir", "Charpentier", "Cuisinier"}
         Dim db As New CBaseClass
         db.CnMySQL.Open()
-        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand
+        Dim cmd As New Global.MySql.Data.MySqlClient.MySqlCommand
         cmd.Connection = db.CnMySQL
         ' All three craft tables are emptied before rebuilding, with no transaction. A failure
         ' later in this method leaves them partly filled.
@@ -1715,7 +1715,7 @@ Public Class CServer
         cmd.Parameters.AddWithValue("@Key", DBNull.Value)
         cmd.Parameters.AddWithValue("@Title", DBNull.Value)
 
-        For Each sk As CSkill In Me.World.Skills.Skills()
+        For Each sk As CSkill In Me.World.Skills.Skills
             ' The three parameters are reused for every skill, and BaseID must be numeric for
             ' CInt.
             cmd.Parameters(0).Value = CInt(sk.BaseID)

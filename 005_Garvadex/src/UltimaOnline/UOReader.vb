@@ -11,6 +11,12 @@ Namespace UltimaOnline
         Public Extra As Int32
 	End Structure
 
+    Public Structure Entry3D
+        Public lookup As Integer
+        Public length As Integer
+        Public extra As Integer
+    End Structure
+
     ''' <summary>
     ''' The same fields, plus file and index.
     ''' </summary>
