@@ -3,6 +3,11 @@ Imports MySql.Data.MySqlClient
 
 Public Class CBaseMysql
 
+    ''' <summary>
+    ''' Prefix of the forum's tables.
+    ''' </summary>
+    Public Const TABLE_PREFIX As String = "phpbb_"
+
     Public Function Implode(ByVal separator As String, ByVal tb As ArrayList) As String
         Implode = ""
         For Each a As String In tb
