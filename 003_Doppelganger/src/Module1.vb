@@ -106,7 +106,7 @@ Module Module1
                     Environment.Exit(0)
                 Case "patchverdata"
                     sc.PatchVerdata()
-                Case "test"
+                Case "test", "e"
                     sc.ResourcesReport()
                 Case "getdefnameval"
                     Dim val As String = sc.GetDefnameValue(o.Value)

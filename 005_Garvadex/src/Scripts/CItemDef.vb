@@ -125,13 +125,13 @@ Public Class CItemDef : Inherits CObjBase
 				number = -1
 				defname = poslist
 			Else
-				' A token containing "." counts as a value even if IsNumeric rejects it, and it is
-				' passed to Eval.
+				' A token containing "." counts as a value even if IsNumeric rejects it. Its dots are
+				' dropped before Eval whatever the culture, so "80.0" gives 800 tenths.
 				If IsNumeric(split(0)) Or InStr(split(0), ".", CompareMethod.Text) Then
-					number = Eval(split(0))
+					number = Eval(split(0).Replace(".", ""))
 					defname = split(1)
 				ElseIf IsNumeric(split(1)) Or InStr(split(1), ".", CompareMethod.Text) Then
-					number = Eval(split(1))
+					number = Eval(split(1).Replace(".", ""))
 					defname = split(0)
 				Else
 					CLog.Log(ScriptFile, 0, "ERROR in GetSkillMakeList -> '" + poslist + "' ITEMBASEID = " + BaseID)

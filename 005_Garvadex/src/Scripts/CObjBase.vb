@@ -402,8 +402,7 @@ Namespace Scripts
 
 		''' <summary>
 		''' MemberwiseClone leaves the copy pointing at this object's lists. Each readable and
-		''' writable List(Of String) property gets its own copy below. Events is a field, not a
-		''' property, so the copy shares the same Events list.
+		''' writable List(Of String) property, the tags and the events get their own copies below.
 		''' </summary>
 		Public Overridable Function Clone() As Object Implements System.ICloneable.Clone
 
@@ -427,6 +426,7 @@ Namespace Scripts
 			For Each t As CTag In Tags
 				tmp.SetTagValue(t.Name, t.Value)
 			Next
+			tmp.Events = Events.Select(Function(e) New CEvent With {.Name = e.Name, .Lines = New List(Of String)(e.Lines)}).ToList
 			Return tmp
 
 		End Function

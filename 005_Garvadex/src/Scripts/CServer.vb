@@ -212,6 +212,7 @@ Public Class CServer
         Catch ex As System.IO.FileNotFoundException
             LogLine("Erreur de chargement des comptes -> Fichier non trouvé (SPHEREPATH=" & SpherePath & "\accounts\sphereaccu.scp)")
         End Try
+        World.LoadSaves()
 
         LogLine("")
         ' + binds tighter than &, so the two counts are added before the text is joined. 3 chars
@@ -388,7 +389,7 @@ Public Class CServer
         Dim buyitem, sellitem As CItemTemplateItem
         Dim deftext As String
         For Each [template] As CItemTemplate In World.ItemsTemplate
-            If [template].SellItems.Count > 0 Or [template].SellItems.Count > 0 Then
+            If [template].BuyItems.Count > 0 Or [template].SellItems.Count > 0 Then
                 For Each buyitem In [template].BuyItems
                     Dim citem As CItemDef = CItemDef.GetItem(buyitem.ItemID, World)
                     If citem Is Nothing Then
