@@ -69,7 +69,7 @@ Public Class Service1
             Dim path As String = ConfigurationManager.AppSettings("dir")
             Dim filenum As Integer = FreeFile()
 
-            FileOpen(filenum, path & "\accounts\sphereacct.scp", OpenMode.Append)
+            FileOpen(filenum, path & "\Accounts\sphereacct.scp", OpenMode.Append)
             PrintLine(filenum, "// Test")
             FileClose(filenum)
         Catch ex As Exception
@@ -111,7 +111,7 @@ Public Class Service1
         Try
             Dim path As String = ConfigurationManager.AppSettings("dir")
             Dim filenum As Integer = FreeFile()
-            FileOpen(filenum, path & "\accounts\sphereacct.scp", OpenMode.Append)
+            FileOpen(filenum, path & "\Accounts\sphereacct.scp", OpenMode.Append)
             PrintLine(filenum, "[" & login & "]")
             PrintLine(filenum, "PASSWORD=" & md5pass.ToLower())
             If plevel > 1 Then PrintLine(filenum, "PLEVEL=" & plevel)
