@@ -1,4 +1,6 @@
+Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
+Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' The console as the README starts it (stubs/console) on the sample shard, commands on its input.
@@ -87,5 +89,34 @@ Public Class ConsoleTests
         Assert.Contains("GetItem(i_gold_rare) in tm_vendor_smith", output)
         Assert.Contains("GetItem(i_robe_fancy) DEFNAME='' in tm_vendor_tailor", output)
         Assert.DoesNotContain("i_ingot_iron)", output)
+    End Sub
+
+    <Fact>
+    Public Sub CraftMenusOnMySQL()
+        Run("m", "x")
+        Dim db As New Garvadex.CBaseClass
+        db.CnMySQL.Open()
+        Dim cmd As New MySqlCommand("SELECT c.skill, s.name, i.itemdefname, i.skillvalue FROM craft_items i JOIN craft_subcategory s ON s.id = i.craft_subcategory JOIN craft_categories c ON c.id = s.catid WHERE i.itemdefname = 'i_platemail_chest'", db.CnMySQL)
+        Using r As MySqlDataReader = cmd.ExecuteReader()
+            Assert.True(r.Read())
+            Assert.Equal({"blacksmithing", "Armures de plaques", "i_platemail_chest", "800"}, {r(0), r(1), r(2), r(3).ToString})
+        End Using
+        db.CnMySQL.Close()
+        Assert.Matches("(?s)\[Dialog d_blacksmithing\].*dtext 50 50 1152 Armures.*\[Dialog d_blacksmithing_1\]", Export("Garvadex_sys_crafting_blacksmithing.scp"))
+    End Sub
+
+    <Fact>
+    Public Sub CharactersReportOnSqlServer()
+        Run("c", "x")
+        Dim db As New Garvadex.CBaseClass
+        db.CnGarvadex.Open()
+        Dim cmd As New SqlCommand("SELECT c.Name, c.Account, s.SkillValue, t.TagValue FROM WorldChar c JOIN WorldCharSkill s ON s.UID = c.UID JOIN WorldTag t ON t.UID = c.UID ORDER BY s.SkillValue DESC", db.CnGarvadex)
+        Using r As SqlDataReader = cmd.ExecuteReader()
+            Assert.True(r.Read())
+            Assert.Equal({"Miratix", "admin", "800", "Humain"}, {r(0), r(1), r(2).ToString, r(3)})
+        End Using
+        cmd.CommandText = "SELECT COUNT(*) FROM WorldSkill"
+        Assert.True(CInt(cmd.ExecuteScalar()) > 0)
+        db.CnGarvadex.Close()
     End Sub
 End Class

@@ -1700,7 +1700,7 @@ Public Class CServer
     End Sub
 
     Public Sub CharactersReport()
-        Dim cn As New System.Data.SqlClient.SqlConnection("workstation id=""P3-DUAL"";packet size=4096;integrated security=SSPI;data source="".\SQLEXPRESS"";persist security info=False;initial catalog=inscriptions")
+        Dim cn As System.Data.SqlClient.SqlConnection = New CBaseClass().CnGarvadex
         Dim cmd As New System.Data.SqlClient.SqlCommand
         cmd.Connection = cn
         cn.Open()
