@@ -838,10 +838,11 @@ Public Class CServer
 
     ''' <summary>
     ''' Mirrors the script tree into a sibling folder named path &amp; "_new". CreateDirectory does
-    ''' nothing if that folder already exists.
+    ''' nothing if that folder already exists. It is given the full path: under Mono a relative
+    ''' SpherePath joined with "\" would otherwise make one folder named "shard\scripts_new".
     ''' </summary>
     Private Sub ExportAllItems(ByVal path As String, ByVal st As CStaticReplacer)
-        Dim d As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(path & "_new")
+        Dim d As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(System.IO.Path.GetFullPath(path & "_new"))
         Dim dNew As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path & "_new")
         Dim dOld As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path)
 
@@ -1197,6 +1198,7 @@ Public Class CServer
         ExportBlackSmithMenu()
 
         LogLine("saving Statics0.mul...")
+        StaticRemp.ReplaceAllTileID(New System.IO.FileInfo(ImportedUOClient.Path.FullName & "\statics0.mul"), New System.IO.FileInfo(System.Environment.CurrentDirectory & "\Export\statics0.mul"))
 
         LogLine("Done !")
     End Sub
@@ -1696,7 +1698,7 @@ Public Class CServer
         ' The target size is passed to ExpandMap, and output goes to the Export subfolder of the
         ' client path.
         p.ExpandMap(New Size(7168, 4096), New System.IO.DirectoryInfo(Me.DefaultUOClient.Path.FullName & "\Export"))
-        Me.LogLine("Exportation completed on '" & Me.DefaultUOClient.Path.FullName & "\*_new.mul'")
+        Me.LogLine("Exportation completed on '" & Me.DefaultUOClient.Path.FullName & "\Export' (map0.mul, staidx0.mul, statics0.mul)")
     End Sub
 
     Public Sub CharactersReport()

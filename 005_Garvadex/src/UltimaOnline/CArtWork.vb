@@ -11,7 +11,7 @@ Public Class CArtWork
     Sub New(ByVal UltimaOnlineClient As CUltimaOnlineClient)
 
         Dim idxBin As Integer = FreeFile()
-        FileOpen(idxBin, UltimaOnlineClient.Path.FullName & "\ArtIdx.mul", OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+        FileOpen(idxBin, UltimaOnlineClient.Path.FullName & "\artidx.mul", OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
         ' Seek positions are 1-based, so &H30001 starts reading at byte offset &H30000 (196608).
         Seek(idxBin, &H30001)
 

@@ -51,7 +51,7 @@ Namespace UltimaOnline
             CurBlock += CurCell
             Dim Result As MapTile
             Dim handle As Integer = FreeFile()
-            FileOpen(handle, Path.FullName & "\" & "map0.mul", OpenMode.Binary)
+            FileOpen(handle, xFile.FullName, OpenMode.Binary)
             Seek(handle, CurBlock)
             FileGet(handle, Result.TileID)
             Dim Z As Short
@@ -94,7 +94,7 @@ Namespace UltimaOnline
             Dim DataSize As Integer
             If CurBlock < 0 Then Return Nothing
             IDXStatics = FreeFile()
-            FileOpen(IDXStatics, Path.FullName & "\" & "StaIdx0.mul", OpenMode.Binary)
+            FileOpen(IDXStatics, xFile.Directory.FullName & "\" & "staidx0.mul", OpenMode.Binary)
             Seek(IDXStatics, CurBlock)
             FileGet(IDXStatics, DataLookUp)
             FileGet(IDXStatics, DataSize)
@@ -106,10 +106,10 @@ Namespace UltimaOnline
             'Bueno la CELDA ya la tenemos....
             Dim MULStatic As Integer
             MULStatic = FreeFile()
-            FileOpen(MULStatic, Path.FullName & "\" & "Statics0.mul", OpenMode.Binary)
+            FileOpen(MULStatic, xFile.Directory.FullName & "\" & "statics0.mul", OpenMode.Binary)
             ' Adds 1 to turn the 0-based lookup into Seek's 1-based position.
             Seek(MULStatic, DataLookUp + 1)
-            For I As Long = 0 To DataSize \ 7
+            For I As Long = 0 To DataSize \ 7 - 1
                 Dim TID As Short
                 Dim _x As Byte
                 Dim _y As Byte
@@ -248,6 +248,9 @@ Namespace UltimaOnline
                                     Current += 7
                                 End If
                             Next
+                            ' The statics are packed anew, so the new index points where they were written.
+                            DATA0 = CInt(fsSW2.Position) - Current
+                            DATA1 = Current
                         End If
                     Else
                     End If

@@ -40,8 +40,8 @@ Namespace UltimaOnline
             Dim Result As Int16
             Dim handle As Int16 = FreeFile()
             Dim Tile As Short = TileID
-            FileOpen(handle, Path.FullName & "\" & "radarcol.mul", OpenMode.Binary)
-            Seek(handle, Tile)
+            FileOpen(handle, xFile.FullName, OpenMode.Binary)
+            Seek(handle, Tile * 2 + 1)
             FileGet(handle, Result)
             FileClose(handle)
             Return Result

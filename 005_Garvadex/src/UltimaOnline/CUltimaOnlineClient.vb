@@ -585,7 +585,7 @@ Public Class CUltimaOnlineClient
         RaiseEvent Message(Me, New ClientMessageEventArgs("Map expand completed on '" & TargetDir.FullName & "'"))
                            
         ' *** Change tile index
-        My.Computer.FileSystem.RenameFile(TargetDir.FullName & "\statics0.mul", "statics0.old")
+        My.Computer.FileSystem.RenameFile(TargetDir.FullName & "\statics0.mul", "Statics0.old")
         RaiseEvent Message(Me, New ClientMessageEventArgs("Change statics on the map for moved itemID..."))
         StaticsReplacer.ReplaceAllTileID(New IO.FileInfo(TargetDir.FullName & "\Statics0.old"), New IO.FileInfo(TargetDir.FullName & "\Statics0.mul"))
         IO.File.Delete(TargetDir.FullName & "\Statics0.old")

@@ -37,9 +37,9 @@ Namespace UltimaOnline
                     curSkill = New TSkill
                     fs.Seek(LookUp, System.IO.SeekOrigin.Begin)
                     curSkill.isAction = br.ReadBoolean
-                    ' ReadChars decodes with the reader's default encoding, UTF-8, and reads
-                    ' Idx.Length characters.
-                    curSkill.Name = New String(br.ReadChars(Idx.Length))
+                    ' ReadChars decodes with the reader's default encoding, UTF-8, and reads the
+                    ' Idx.Length - 1 characters after the Boolean byte.
+                    curSkill.Name = New String(br.ReadChars(Idx.Length - 1))
                     curSkill.SkillIndex = CurIndex
                     ReDim Preserve xSkills(xSkills.Length)
                     xSkills(UBound(xSkills)) = curSkill

@@ -28,9 +28,9 @@ Namespace UltimaOnline
             Dim ESector() As CSector = New CSector(393216) {}
             Dim [ME] As Integer
             LibreIDX = FreeFile()
-            FileOpen(LibreIDX, UltimaOnline.Path.FullName & "\StaIdx0.mul", OpenMode.Binary)
+            FileOpen(LibreIDX, UltimaOnline.Path.FullName & "\staidx0.mul", OpenMode.Binary)
             LibreMUL = FreeFile()
-            FileOpen(LibreMUL, UltimaOnline.Path.FullName & "\Statics0.mul", OpenMode.Binary)
+            FileOpen(LibreMUL, UltimaOnline.Path.FullName & "\statics0.mul", OpenMode.Binary)
             For y As Integer = 0 To 511
                 For x As Integer = 0 To 767
                     ESector([ME]) = New CSector
@@ -52,7 +52,7 @@ Namespace UltimaOnline
                     If Not IDX < 0 Then
                         ' Adds 1 to turn the 0-based lookup into Seek's 1-based position.
                         Seek(LibreMUL, IDX + 1)
-                        For I As Long = 0 To TamanoStaticBlock \ 7
+                        For I As Long = 0 To TamanoStaticBlock \ 7 - 1
                             ReDim Preserve ESector([ME]).Items(ESector([ME]).Items.Length)
                             Dim ID As Integer = UBound(ESector([ME]).Items)
                             ESector([ME]).Items(ID) = New CStaticBlock
@@ -88,7 +88,7 @@ Namespace UltimaOnline
             ' file is opened.
             If IDX < 0 Then Return Nothing
             LibreIDX = FreeFile()
-            FileOpen(LibreIDX, UltimaOnlineClient.Path.FullName & "\StaIdx0.mul", OpenMode.Binary)
+            FileOpen(LibreIDX, UltimaOnlineClient.Path.FullName & "\staidx0.mul", OpenMode.Binary)
             Seek(LibreIDX, IDX)
             FileGet(LibreIDX, IDX)
             FileGet(LibreIDX, TamanoStaticBlock)
@@ -97,9 +97,9 @@ Namespace UltimaOnline
             If IDX = -1 Then Return Nothing
             'Abro el statics0.mul
             LibreMUL = FreeFile()
-            FileOpen(LibreMUL, UltimaOnlineClient.Path.FullName & "\Statics0.mul", OpenMode.Binary)
+            FileOpen(LibreMUL, UltimaOnlineClient.Path.FullName & "\statics0.mul", OpenMode.Binary)
             Seek(LibreMUL, IDX + 1)
-            For I As Long = 0 To TamanoStaticBlock \ 7
+            For I As Long = 0 To TamanoStaticBlock \ 7 - 1
                 ReDim Preserve Statics(Statics.Length)
                 Dim ID As Integer = UBound(Statics)
                 Statics(ID) = New CStaticBlock

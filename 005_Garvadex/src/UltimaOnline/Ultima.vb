@@ -29,9 +29,6 @@ Namespace UltimaOnline
 
         Public Sub ReplaceAllTileID(ByVal SourceMulFile As System.IO.FileInfo, ByVal NewMulFile As System.IO.FileInfo)
 
-            ' With no replacements, no output file is created.
-            If RemplacementIDs.Count = 0 Then Exit Sub
-
             Dim fsInput As System.IO.FileStream = New System.IO.FileStream(SourceMulFile.FullName, IO.FileMode.Open, IO.FileAccess.Read)
             Dim fsOutput As System.IO.FileStream = New System.IO.FileStream(NewMulFile.FullName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
 
@@ -294,8 +291,10 @@ Namespace UltimaOnline
         Public Sub AddEntry(ByVal VerdataEntry As CVerdataEntry)
 
             ' Reading VerdataData first forces the lazy load, so the new entry lands after the
-            ' entries from the file rather than in an empty array.
-            ReDim Preserve xVerdataData(VerdataData.Length)
+            ' entries from the file. It must come before the ReDim, which takes the old array
+            ' before it evaluates the new bound.
+            Dim Count As Integer = VerdataData.Length
+            ReDim Preserve xVerdataData(Count)
             xVerdataData(UBound(xVerdataData)) = VerdataEntry
 
         End Sub
@@ -406,6 +405,11 @@ Namespace UltimaOnline
 
         Public Sub SaveAs(ByVal NewFile As System.IO.FileInfo)
 
+            ' Every block is read into its cache before the target is opened, so the target may be
+            ' the file the entries were loaded from.
+            For Each Block As CVerdataEntry In VerdataData
+                If Block.Lookup <> -1 Then Dim Data() As Byte = Block.GetData
+            Next
             Dim fs As System.IO.FileStream = New System.IO.FileStream(NewFile.FullName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.Write)
             Dim ms As BinaryWriter = New BinaryWriter(fs)
 
@@ -524,7 +528,7 @@ Namespace UltimaOnline
                         IdxName = "gumpidx.mul"
                     Case CVerdata.TFileID.Statics
                         FileName = "statics0.mul"
-                        IdxName = "staidx0.idx"
+                        IdxName = "staidx0.mul"
                     Case CVerdata.TFileID.Skills
                         FileName = "skills.mul"
                         IdxName = "skills.idx"
