@@ -219,6 +219,9 @@ Public Class frmMain
             ' handlers read.
             n.Tag = c.AddSubClass(frm.className)
             trvClasses.SelectedNode.Nodes.Add(n)
+            ' The new class joins the classes that Save writes.
+            ReDim Preserve Classes(Classes.Length)
+            Classes(UBound(Classes)) = CType(n.Tag, CClass)
         End If
     End Sub
 

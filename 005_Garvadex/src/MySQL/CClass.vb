@@ -348,7 +348,10 @@ Public Class CClass
         com.CommandText = "SELECT MAX(classuid) FROM classes"
         ret.xclassuid = com.ExecuteScalar()
         ret.Name = newname
-        ' Parent is set before copying so CountParent works when the new class is saved.
+        ' Parent and armour level are those of the new row; the parent is set before copying so
+        ' CountParent works when the new class is saved.
+        ret.xparentuid = ClassUID
+        ret.xArmorLvl = ArmorLvl
         ret.xParent = Me
 
         ' This copies the parent's skills and feats. Values of zero or less are not carried over,
