@@ -120,6 +120,9 @@ CREATE TABLE phpbb_users (
     user_rank int NOT NULL DEFAULT 0
 );
 
+-- A board is installed with its guest account; AddUser numbers new users from MAX(user_id) + 1.
+INSERT INTO phpbb_users (user_id, username, user_active) VALUES (-1, 'Anonymous', 0);
+
 CREATE TABLE phpbb_groups (
     group_id mediumint(8) NOT NULL AUTO_INCREMENT PRIMARY KEY,
     group_name varchar(40) NOT NULL DEFAULT '',

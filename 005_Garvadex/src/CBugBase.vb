@@ -287,26 +287,26 @@ Public Class CBug
     Public Shared Function GetBugs() As CBug()
 
         Dim Cnx As New CBaseClass
-        GetBugs = New CBug() {}
+        Dim bugs As CBug() = New CBug() {}
         Cnx.CnGarvadex.Open()
         Dim Cmd As New SqlCommand("SELECT ID, PostedDate, Description, CompteId, CompteIDGM, Status, KeyWords, FileName FROM Bugs ORDER BY [ID] DESC", Cnx.CnGarvadex)
         Dim Rd As SqlDataReader = Cmd.ExecuteReader
         While Rd.Read
             ' The array grows by one per row, newest bug ID first.
-            ReDim Preserve GetBugs(GetBugs.Length)
-            GetBugs(UBound(GetBugs)) = New CBug
-            GetBugs(UBound(GetBugs)).ID = CType(Rd(0), Integer)
-            GetBugs(UBound(GetBugs)).PostedDate = CType(Rd(1), Date)
-            GetBugs(UBound(GetBugs)).Description = CType(Rd(2), String)
-            GetBugs(UBound(GetBugs)).CompteID = CType(Rd(3), Integer)
-            GetBugs(UBound(GetBugs)).CompteIDGM = CType(Rd(4), Boolean)
-            GetBugs(UBound(GetBugs)).Status = CType(Rd(5), Integer)
-            GetBugs(UBound(GetBugs)).KeyWords = CType(Rd(6) & "", String)
-            GetBugs(UBound(GetBugs)).FileName = CType(Rd(7) & "", String)
+            ReDim Preserve bugs(bugs.Length)
+            bugs(UBound(bugs)) = New CBug
+            bugs(UBound(bugs)).ID = CType(Rd(0), Integer)
+            bugs(UBound(bugs)).PostedDate = CType(Rd(1), Date)
+            bugs(UBound(bugs)).Description = CType(Rd(2), String)
+            bugs(UBound(bugs)).CompteID = CType(Rd(3), Integer)
+            bugs(UBound(bugs)).CompteIDGM = CType(Rd(4), Boolean)
+            bugs(UBound(bugs)).Status = CType(Rd(5), Integer)
+            bugs(UBound(bugs)).KeyWords = CType(Rd(6) & "", String)
+            bugs(UBound(bugs)).FileName = CType(Rd(7) & "", String)
         End While
         Rd.Close()
         Cnx.CnGarvadex.Close()
-
+        Return bugs
     End Function
 
 
@@ -327,15 +327,15 @@ Public Class CBug
     ''' </summary>
     Public Function GetBugNotes() As CBugNote()
 
-        GetBugNotes = New CBugNote() {}
+        Dim notes As CBugNote() = New CBugNote() {}
         Dim Cnx As New CBaseClass
         Cnx.CnGarvadex.Open()
         Dim Cmd As New SqlCommand("SELECT ID, PostedDate, Description, CompteID, CompteIDGM From BugInfo WHERE BugID = " & Me.ID, Cnx.CnGarvadex)
         Dim Rd As SqlDataReader = Cmd.ExecuteReader
         While Rd.Read
-            ReDim Preserve GetBugNotes(GetBugNotes.Length)
-            GetBugNotes(UBound(GetBugNotes)) = New CBugNote
-            With GetBugNotes(UBound(GetBugNotes))
+            ReDim Preserve notes(notes.Length)
+            notes(UBound(notes)) = New CBugNote
+            With notes(UBound(notes))
                 .BugID = Me.ID
                 .CompteID = Rd("CompteID")
                 .CompteIDGM = Rd("CompteIDGM")
@@ -346,6 +346,7 @@ Public Class CBug
         End While
         Rd.Close()
         Cnx.CnGarvadex.Close()
+        Return notes
     End Function
 
     ''' <summary>

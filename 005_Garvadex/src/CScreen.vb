@@ -134,7 +134,9 @@ Public Class CScreen
         Dim ArRand(2) As Integer
 
         Dim cRand As New Random
-        While Not ((ArRand(0) <> ArRand(1)) And (ArRand(0) <> ArRand(2)) And (ArRand(1) <> ArRand(2)))
+        ' With fewer than three accepted images, all of them are returned.
+        If ArScreens.Count < 3 Then ArRand = ArScreens.ToArray(GetType(Integer))
+        While ArRand.Length = 3 AndAlso Not ((ArRand(0) <> ArRand(1)) And (ArRand(0) <> ArRand(2)) And (ArRand(1) <> ArRand(2)))
             ArRand(0) = ArScreens(cRand.Next(0, ArScreens.Count))
             ArRand(1) = ArScreens(cRand.Next(0, ArScreens.Count))
             ArRand(2) = ArScreens(cRand.Next(0, ArScreens.Count))
