@@ -39,19 +39,19 @@ Partial Public Class CIMGScreen
                         Dim sImageLoc As String
 
                         Dim LastScreen As CScreen = CScreen.GetLastScreen
-                        Img.Width.Pixel(SiteSetting.IMAGE_WIDTH)
-                        Img.Height.Pixel(SiteSetting.IMAGE_HEIGHT)
-                        sImageLoc = String.Format("../GetImage.aspx?ImgID={0}&size=big", sc.ID)
+                        Img.Width = Unit.Pixel(SiteSetting.IMAGE_WIDTH)
+                        Img.Height = Unit.Pixel(SiteSetting.IMAGE_HEIGHT)
+                        sImageLoc = String.Format("GetImage.aspx?ImgID={0}&size=big", sc.ID)
                         Img.ImageUrl = sImageLoc
 
-                        HplScreen.Width.Pixel(SiteSetting.IMAGE_WIDTH)
-                        HplScreen.Height.Pixel(SiteSetting.IMAGE_HEIGHT)
+                        HplScreen.Width = Unit.Pixel(SiteSetting.IMAGE_WIDTH)
+                        HplScreen.Height = Unit.Pixel(SiteSetting.IMAGE_HEIGHT)
                         If LastScreen.ID = sc.ID Then sc.Desc = Traduction.Traduction_IDX_LastScreen(Session("Language")) & " : " & sc.Desc
                         HplScreen.ToolTip = Traduction.Traduction_Screen_Title(Session("Language")) & sc.Desc
                         HplScreen.ImageUrl = sImageLoc
-                        HplScreen.NavigateUrl = String.Format("../CScreenDetail.aspx?ImgID={0}", sc.ID)
+                        HplScreen.NavigateUrl = String.Format("CScreenDetail.aspx?ImgID={0}", sc.ID)
                         HplScreen.Controls.Add(Img)
-                        With MyTable.Rows(Cpt).Cells(0)
+                        With MyTable.Rows((Cpt - 1) \ 4 + 1).Cells((Cpt - 1) Mod 4)
                             .Controls.Add(HplScreen)
                         End With
                         Cpt += 1
@@ -76,19 +76,19 @@ Partial Public Class CIMGScreen
                 Dim sImageLoc As String
 
                 Dim LastScreen As CScreen = CScreen.GetLastScreen
-                Img.Width.Pixel(SiteSetting.IMAGE_WIDTH)
-                Img.Height.Pixel(SiteSetting.IMAGE_HEIGHT)
+                Img.Width = Unit.Pixel(SiteSetting.IMAGE_WIDTH)
+                Img.Height = Unit.Pixel(SiteSetting.IMAGE_HEIGHT)
                 sImageLoc = String.Format("GetImage.aspx?ImgID={0}&size=big", sc.ID)
                 Img.ImageUrl = sImageLoc
 
-                HplScreen.Width.Pixel(SiteSetting.IMAGE_WIDTH)
-                HplScreen.Height.Pixel(SiteSetting.IMAGE_HEIGHT)
+                HplScreen.Width = Unit.Pixel(SiteSetting.IMAGE_WIDTH)
+                HplScreen.Height = Unit.Pixel(SiteSetting.IMAGE_HEIGHT)
                 If LastScreen.ID = sc.ID Then sc.Desc = Traduction.Traduction_IDX_LastScreen(Session("Language")) & " : " & sc.Desc
                 HplScreen.ToolTip = Traduction.Traduction_Screen_Title(Session("Language")) & sc.Desc
                 HplScreen.ImageUrl = sImageLoc
                 HplScreen.NavigateUrl = String.Format("CScreenDetail.aspx?ImgID={0}", sc.ID)
                 HplScreen.Controls.Add(Img)
-                With MyTable.Rows(Cpt).Cells(0)
+                With MyTable.Rows((Cpt - 1) \ 4 + 1).Cells((Cpt - 1) Mod 4)
                     .Controls.Add(HplScreen)
                 End With
                 Cpt += 1
