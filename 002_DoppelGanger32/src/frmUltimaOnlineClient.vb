@@ -41,9 +41,9 @@ Public Class frmUltimaOnlineClient
                         l_FriendlyText = l_Data.m_Name
                     End If
 
-                Case Garvadex.UltimaOnline.CVerdata.TFileID.Anim
+                Case Garvadex.UltimaOnline.CVerdata.TFileID.AnimMul
 
-                Case Garvadex.UltimaOnline.CVerdata.TFileID.Gump
+                Case Garvadex.UltimaOnline.CVerdata.TFileID.GumpArt
                     ' Only Gump indexes from &HC350 up get a name; lower ones leave the column
                     ' empty.
                     If UoClient.TileData IsNot Nothing AndAlso Entry.Index >= &HC350 Then

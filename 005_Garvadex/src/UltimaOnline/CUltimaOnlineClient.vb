@@ -827,13 +827,13 @@ Public Class CUltimaOnlineClient
     Private Sub VerdataBlockPatched(ByVal sender As Object, ByVal e As CVerdata.PatchedEventArgs) Handles xVerdata.BlockPatched
         Dim Sfilename As String = ""
         Select Case e.Block.FileID
-            Case CVerdata.TFileID.Animation, CVerdata.TFileID.AnimationEquip
+            Case CVerdata.TFileID.AnimMul
                 Sfilename = "Anim"
             Case CVerdata.TFileID.AnimData
                 Sfilename = "AnimData"
-            Case CVerdata.TFileID.Art, CVerdata.TFileID.ArtLegacyMUL
+            Case CVerdata.TFileID.Art
                 Sfilename = "Art"
-            Case CVerdata.TFileID.GumpArt, CVerdata.TFileID.GumpArtLD
+            Case CVerdata.TFileID.GumpArt
                 Sfilename = "Gumps"
         End Select
         RaiseEvent Message(Me, New ClientMessageEventArgs("Verdata patched FileID = " & Sfilename & ", Index = " & e.Block.Index))

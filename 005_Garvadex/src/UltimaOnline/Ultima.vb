@@ -342,13 +342,6 @@ Namespace UltimaOnline
             Skills
             TileData = 30
             AnimData
-            ' Other names that callers give the same files.
-            Anim = AnimMul
-            Animation = AnimMul
-            AnimationEquip = AnimMul
-            ArtLegacyMUL = Art
-            Gump = GumpArt
-            GumpArtLD = GumpArt
 
         End Enum
 
