@@ -102,10 +102,11 @@ Public Class CForumTopics
         queryString = New MySqlCommand()
         Select Case ord
             Case Order.Asc
-                queryString.CommandText = "select t.topic_id, t.topic_title, t.topic_poster, t.topic_time, t.topic_views, t.topic_replies, t.topic_first_post_id, t.topic_last_post_id, p.post_time from " & CF.TABLE_PREFIX & "topics t INNER JOIN " & CF.TABLE_PREFIX & "posts p ON t.topic_last_post_id = p.post_id where t.forum_id = " & forumid & " order by p.post_time ASC"
+                queryString.CommandText = "select t.topic_id, t.topic_title, t.topic_poster, t.topic_time, t.topic_views, t.topic_replies, t.topic_first_post_id, t.topic_last_post_id, p.post_time from " & CF.TABLE_PREFIX & "topics t INNER JOIN " & CF.TABLE_PREFIX & "posts p ON t.topic_last_post_id = p.post_id where t.forum_id = ?forumid order by p.post_time ASC"
             Case Order.Desc
-                queryString.CommandText = "select t.topic_id, t.topic_title, t.topic_poster, t.topic_time, t.topic_views, t.topic_replies, t.topic_first_post_id, t.topic_last_post_id, p.post_time from " & CF.TABLE_PREFIX & "topics t INNER JOIN " & CF.TABLE_PREFIX & "posts p ON t.topic_last_post_id = p.post_id where t.forum_id = " & forumid & " order by p.post_time DESC"
+                queryString.CommandText = "select t.topic_id, t.topic_title, t.topic_poster, t.topic_time, t.topic_views, t.topic_replies, t.topic_first_post_id, t.topic_last_post_id, p.post_time from " & CF.TABLE_PREFIX & "topics t INNER JOIN " & CF.TABLE_PREFIX & "posts p ON t.topic_last_post_id = p.post_id where t.forum_id = ?forumid order by p.post_time DESC"
         End Select
+        queryString.Parameters.AddWithValue("?forumid", forumid)
         queryString.Connection = BD.CnMySQL
         queryString.Connection.Open()
         dataReader = queryString.ExecuteReader

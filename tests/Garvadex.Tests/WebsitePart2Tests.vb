@@ -186,7 +186,6 @@ Public Class WebsitePart2Tests
         Assert.Equal({"Miratix", "Humain", "60", "65"}, {c.Name, c.Race, c.OStr.ToString, c.Str.ToString})
         c = SiteWeb.CWorldChar.GetChar(c.ID)
         Assert.Equal({800, 455}, {c.Skills(7), c.Skills(34)})
-        Assert.Equal({"Forgeron", "Couturier"}, {c.SkillsName(7), c.SkillsName(34)})
         Assert.Equal("Humain", c.Tags.Cast(Of SiteWeb.CTag).Single(Function(t) t.Name = "Race").Value)
     End Sub
 

@@ -72,11 +72,14 @@ Public Class CWorldChar
         End While
         Reader.Close()
 
-        ' Each title goes to the slot of its skill ID, like Skills; an ID outside 0 to 54 throws.
-        Command.CommandText = "SELECT ID, Title from WorldSkill"
+        Dim i As Integer
+        ' Titles fill consecutive slots in the order the rows come back. More than 55 rows overrun
+        ' SkillsName.
+        Command.CommandText = "SELECT Title from WorldSkill"
         Reader = Command.ExecuteReader
         While Reader.Read
-            WorldChar.SkillsName(Reader(0)) = Reader(1)
+            WorldChar.SkillsName(i) = Reader(0)
+            i += 1
         End While
         Reader.Close()
 
