@@ -369,6 +369,7 @@ Public Class CGM
             If LastValues.IsDisabled <> IsDisabled OrElse LastValues.nPlevel <> nPlevel Then Srv.SetAccountState(Login, IsDisabled, False, nPlevel)
             If LastValues.Password <> Password Then Srv.SetPassword(Login, Password)
         End If
+        ClearCacheAfterSave()
 
     End Sub
 End Class

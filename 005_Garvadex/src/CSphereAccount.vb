@@ -25,7 +25,7 @@ Public Class CSphereAccount
     ''' <param name="login">Login du compte</param>
     ''' <param name="isblocked">Etat du compte, nul pour utiliser sa propre numérotation (NITRO, LightPl...)</param>   
     ''' <param name="plevel">Nouveau niveau du compte, nul pour utiliser sa propre numérotation</param>
-    Public Sub SetAccountState(ByVal login, ByVal isblocked, Optional ByVal isjailed = Nothing, Optional ByVal plevel = Nothing)
+    Public Sub SetAccountState(ByVal login, ByVal isblocked, Optional ByVal isjailed = False, Optional ByVal plevel = Nothing)
         Modify(login, Nothing, isblocked, isjailed, plevel)
     End Sub
 
