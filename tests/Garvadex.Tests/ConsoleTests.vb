@@ -9,20 +9,7 @@ Public Class ConsoleTests
     Private ReadOnly Work As String = Repo.NewFolder()
 
     Private Function Run(ByVal ParamArray commands() As String) As String
-        Dim psi As New ProcessStartInfo("bash", """" & Repo.Combine("stubs/console") & """ """ & Work & """")
-        psi.UseShellExecute = False
-        psi.RedirectStandardInput = True
-        psi.RedirectStandardOutput = True
-        Using p As Process = Process.Start(psi)
-            For Each c As String In commands
-                p.StandardInput.WriteLine(c)
-            Next
-            p.StandardInput.Close()
-            Dim output As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Assert.Equal(0, p.ExitCode)
-            Return output
-        End Using
+        Return Repo.RunConsole(Work, commands)
     End Function
 
     Private Function Export(ByVal name As String) As String

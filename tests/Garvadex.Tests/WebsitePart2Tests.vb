@@ -172,16 +172,7 @@ Public Class WebsitePart2Tests
     ' The console's command c fills the World tables from the sample shard.
     <Fact>
     Public Sub WorldCharactersFromTheConsoleReport()
-        Dim psi As New ProcessStartInfo("bash", """" & Repo.Combine("stubs/console") & """ """ & Repo.NewFolder() & """")
-        psi.UseShellExecute = False
-        psi.RedirectStandardInput = True
-        psi.RedirectStandardOutput = True
-        Using p As Process = Process.Start(psi)
-            p.StandardInput.Write("c" & vbLf & "x" & vbLf)
-            p.StandardInput.Close()
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-        End Using
+        Repo.RunConsole(Repo.NewFolder(), "c", "x")
         Dim c As SiteWeb.CWorldChar = SiteWeb.CWorldChar.GetCharsFromAccount("admin").Single()
         Assert.Equal({"Miratix", "Humain", "60", "65"}, {c.Name, c.Race, c.OStr.ToString, c.Str.ToString})
         c = SiteWeb.CWorldChar.GetChar(c.ID)
