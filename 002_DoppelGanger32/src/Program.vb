@@ -5,7 +5,13 @@ Module Program
     <STAThread()>
     Sub Main(ByVal Args() As String)
         Dim Form As New frmUltimaOnlineClient
-        Form.LoadClient(If(Args.Length > 0, Args(0), New Garvadex.UltimaOnline.CUltimaOnlineClient().Path.FullName))
+        Dim Client As New Garvadex.UltimaOnline.CUltimaOnlineClient()
+        ' With no folder given and no client in the registry the list stays empty.
+        If Args.Length > 0 Then
+            Form.LoadClient(Args(0))
+        ElseIf Client.Path IsNot Nothing Then
+            Form.LoadClient(Client.Path.FullName)
+        End If
         Application.Run(Form)
     End Sub
 End Module

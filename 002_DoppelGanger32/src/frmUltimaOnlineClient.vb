@@ -34,7 +34,7 @@ Public Class frmUltimaOnlineClient
             Select Case Entry.FileID
 
                 Case Garvadex.UltimaOnline.CVerdata.TFileID.Art
-                    If UoClient.TileData IsNot Nothing Then
+                    If UoClient.TileData IsNot Nothing AndAlso Entry.Index >= &H4000 Then
                         ' Art indexes sit 16384 (&H4000) above the tile data item number, so index
                         ' 16400 looks up item 16.
                         Dim l_Data = UoClient.TileData.GetTileData(Entry.Index - 16384)

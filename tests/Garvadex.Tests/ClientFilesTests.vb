@@ -32,7 +32,8 @@ Public Class ClientFilesTests
     Public Sub GenerateScpListsUnscriptedVerdataArt()
         NewClient(Client)
         TileData(Client, (&H13B9, "epee zyx", 2), (&H3001, "hache zyx", 2), (&H3002, "porte zyx", &H20000000))
-        ClientFiles.Verdata(Client, (4, &H53B9, Art(1), 0), (4, &H7001, Art(2), 0), (4, &H7002, Art(3), 0))
+        ' &H10 is land art (below &H4000): valid in verdata, but no item.
+        ClientFiles.Verdata(Client, (4, &H53B9, Art(1), 0), (4, &H7001, Art(2), 0), (4, &H7002, Art(3), 0), (4, &H10, Art(4), 0))
         Dim server As CServer = StartServer(Repo.Combine("stubs/shard"))
         Directory.CreateDirectory(Path.Combine(Work, "Export", "Items"))
         server.GenerateScp()
@@ -59,6 +60,10 @@ Public Class ClientFilesTests
         Radarcol(Path.Combine(import, "default_uo_files"), (&H53B9, &H777S))
         Dim shard As String = Path.Combine(Work, "shard")
         My.Computer.FileSystem.CopyDirectory(Repo.Combine("stubs/shard"), shard)
+        ' Only whole IDs move, and *_defs scripts are passed over.
+        Dim sample As String = Path.Combine(shard, "scripts", "sample_items.scp")
+        File.WriteAllText(sample, File.ReadAllText(sample).Replace("[EOF]", "[DEFNAME ids]" & vbLf & "d_longer 013b90" & vbLf & vbLf & "[EOF]"))
+        File.WriteAllText(Path.Combine(shard, "scripts", "more_defs.scp"), "[DEFNAME more]" & vbLf & "d_sword 013b9" & vbLf & "[EOF]" & vbLf)
         StartServer(shard).InitVerdataExport()
 
         Dim export As String = Path.Combine(Work, "Export")
@@ -73,6 +78,8 @@ Public Class ClientFilesTests
         Assert.Equal("400 {402} 0", File.ReadAllText(Path.Combine(export, "CopieAtEndOf_body.def")).Trim)
         Dim items As String = File.ReadAllText(Path.Combine(shard, "scripts_new", "sample_items.scp"))
         Assert.Contains("[ITEMDEF 03000]" & vbLf & "DEFNAME=i_sword_viking", items)
+        Assert.Contains("d_longer 013b90", items)
+        Assert.False(File.Exists(Path.Combine(shard, "scripts_new", "more_defs.scp")))
         Assert.True(File.Exists(Path.Combine(export, "Garvadex_sys_crafting_blacksmithing.scp")))
     End Sub
 
@@ -197,11 +204,13 @@ Public Class ClientFilesTests
         Directory.CreateDirectory(Path.Combine(shard, "save"))
         File.WriteAllText(Path.Combine(shard, "save", "spherechars.scp"), "[EOF]")
         File.WriteAllText(Path.Combine(shard, "save", "sphereworld.scp"), "[EOF]")
-        File.WriteAllText(Path.Combine(shard, "scripts", "t.scp"), "[ITEMDEF 0100]" & vbLf & "DEFNAME=i_test" & vbLf & "COLOR=03" & vbLf & vbLf & "[CHARDEF 01]" & vbLf & "DEFNAME=c_test" & vbLf & "COLOR=03" & vbLf & vbLf & "[EOF]" & vbLf)
+        File.WriteAllText(Path.Combine(shard, "scripts", "t.scp"), "[ITEMDEF 0100]" & vbLf & "DEFNAME=i_test" & vbLf & "COLOR=03" & vbLf & vbLf & "[ITEMDEF 0101]" & vbLf & "DEFNAME=i_plain" & vbLf & "ID=0100" & vbLf & "COLOR=color_unknown" & vbLf & vbLf & "[CHARDEF 01]" & vbLf & "DEFNAME=c_test" & vbLf & "COLOR=03" & vbLf & vbLf & "[EOF]" & vbLf)
         Dim server As CServer = StartServer(shard)
 
         Dim img As Drawing.Bitmap = CItemDef.GetItem("i_test", server.World).GetImage(server)
         Assert.Equal({&HFF0000F8, 0}, {img.GetPixel(0, 0).ToArgb, img.GetPixel(1, 0).ToArgb})
+        ' An unknown hue defname leaves the image uncoloured.
+        Assert.Equal(&HFFF80000, CItemDef.GetItem("i_plain", server.World).GetImage(server).GetPixel(0, 0).ToArgb)
         Dim frame As Drawing.Bitmap = CChardef.GetChar("c_test", server.World).GetAnimation(server.World)
         Assert.Equal({&HFF0000F8, &HFF0000F8}, {frame.GetPixel(0, 0).ToArgb, frame.GetPixel(1, 0).ToArgb})
     End Sub

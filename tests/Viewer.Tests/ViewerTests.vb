@@ -6,7 +6,7 @@ Imports Garvadex.UltimaOnline
 ' its own, loads the folder and works it through the form's own event handlers.
 Public Class ViewerTests
     ' FileID, Index of each verdata entry; an entry's data is "entry" & Index.
-    Private Shared ReadOnly Entries(,) As Integer = {{4, &H4010}, {12, 50026}, {12, 60026}, {12, 5}, {30, 3}, {6, 100}}
+    Private Shared ReadOnly Entries(,) As Integer = {{4, &H4010}, {12, 50026}, {12, 60026}, {12, 5}, {30, 3}, {6, 100}, {4, &H10}}
     Private Shared ReadOnly Client As String = MakeClient()
 
     Private Shared Function MakeClient() As String
@@ -43,13 +43,13 @@ Public Class ViewerTests
     End Function
 
     ' Runs Body on a thread of its own with the form shown and the client loaded; rethrows its failure.
-    Private Shared Sub WithForm(ByVal Body As Action(Of frmUltimaOnlineClient))
+    Private Shared Sub WithForm(ByVal Body As Action(Of frmUltimaOnlineClient), Optional ByVal Folder As String = Nothing)
         Dim Failure As Exception = Nothing
         Dim T As New Threading.Thread(Sub()
                                           Try
                                               Using Form As New frmUltimaOnlineClient
                                                   Form.Show()
-                                                  Form.LoadClient(Client)
+                                                  Form.LoadClient(If(Folder, Client))
                                                   Body(Form)
                                               End Using
                                           Catch ex As Exception
@@ -81,22 +81,30 @@ Public Class ViewerTests
         WithForm(Sub(Form)
                      Assert.Equal({"FileID", "Index", "Lookup", "Length", "Extra", "Friendly Info"}, List(Form).Columns.Cast(Of ColumnHeader).Select(Function(h) h.Text))
                      Dim Row = List(Form).Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)
-                     Assert.Equal({CVerdata.TFileID.Art.ToString, "16400", "124", "10", "0", "Plate Helm"}, Row)
-                     Assert.Equal({"16400", "50026", "60026", "5", "3", "100"}, Column(Form, 1))
-                     Assert.Equal("Total : 6 verdata entries", Total(Form))
+                     Assert.Equal({CVerdata.TFileID.Art.ToString, "16400", "144", "10", "0", "Plate Helm"}, Row)
+                     Assert.Equal({"16400", "50026", "60026", "5", "3", "100", "16"}, Column(Form, 1))
+                     Assert.Equal("Total : 7 verdata entries", Total(Form))
                  End Sub)
     End Sub
 
     ' Art: the item's name (Index - &H4000); wearable gumps from &HC350: the item worn as that anim,
-    ' from &HEA60 the woman's; lower gumps and other files: no name.
+    ' from &HEA60 the woman's; lower gumps, land art (below &H4000) and other files: no name.
     <Theory>
     <InlineData(0, "Plate Helm")>
     <InlineData(1, "Robe (Male) at 1A")>
     <InlineData(2, "Robe (Woman) at 1A")>
     <InlineData(3, "")>
     <InlineData(4, "")>
+    <InlineData(6, "")>
     Public Sub FriendlyNameFollowsFileAndIndex(ByVal Row As Integer, ByVal Name As String)
         WithForm(Sub(Form) Assert.Equal(Name, Column(Form, 5)(Row)))
+    End Sub
+
+    <Fact> Public Sub WithoutTileDataEveryNameIsEmpty()
+        Dim Folder As String = Path.Combine(Client, "no-tiledata")
+        Directory.CreateDirectory(Folder)
+        File.Copy(Path.Combine(Client, "verdata.mul"), Path.Combine(Folder, "verdata.mul"), True)
+        WithForm(Sub(Form) Assert.Equal({"", "", "", "", "", "", ""}, Column(Form, 5)), Folder)
     End Sub
 
     <Fact> Public Sub DoubleClickShowsTheEntrysData()
@@ -122,8 +130,8 @@ Public Class ViewerTests
                      Fire(Form, "mnuEntry_Opening", Opening)
                      Assert.False(Opening.Cancel)
                      Fire(Form, "mnuDeleteEntry_Click", EventArgs.Empty)
-                     Assert.Equal({"50026", "60026", "5", "100"}, Column(Form, 1))
-                     Assert.Equal("Total : 4 verdata entries", Total(Form))
+                     Assert.Equal({"50026", "60026", "5", "100", "16"}, Column(Form, 1))
+                     Assert.Equal("Total : 5 verdata entries", Total(Form))
                  End Sub)
     End Sub
 
@@ -145,7 +153,7 @@ Public Class ViewerTests
                      Fire(Form, "cmdVerdataSaveAs_Click", EventArgs.Empty)
                  End Sub)
         Dim Saved = New CVerdata(New CUltimaOnlineClient(New DirectoryInfo(Out))).VerdataData
-        Assert.Equal({&H4010, 50026, 5, 3, 100}, Saved.Select(Function(e) e.Index))
+        Assert.Equal({&H4010, 50026, 5, 3, 100, &H10}, Saved.Select(Function(e) e.Index))
         For Each Entry In Saved
             Assert.Equal(Data(Entry.Index), Entry.GetData)
         Next
@@ -154,9 +162,9 @@ Public Class ViewerTests
     <Fact> Public Sub ColumnClickSortsThenReverses()
         WithForm(Sub(Form)
                      Fire(Form, "lstVerdata_ColumnClick", New ColumnClickEventArgs(1))
-                     Assert.Equal({"100", "16400", "3", "5", "50026", "60026"}, Column(Form, 1))
+                     Assert.Equal({"100", "16", "16400", "3", "5", "50026", "60026"}, Column(Form, 1))
                      Fire(Form, "lstVerdata_ColumnClick", New ColumnClickEventArgs(1))
-                     Assert.Equal({"60026", "50026", "5", "3", "16400", "100"}, Column(Form, 1))
+                     Assert.Equal({"60026", "50026", "5", "3", "16400", "16", "100"}, Column(Form, 1))
                  End Sub)
     End Sub
 End Class

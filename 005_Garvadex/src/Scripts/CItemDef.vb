@@ -268,7 +268,7 @@ Public Class CItemDef : Inherits CObjBase
 				Else
 					Dim defname As String = hue
 					hue = serv.GetDefnameValue(defname)
-					If hue Is Nothing = False Then
+					If hue <> "" Then
 						huestr = HexaToNumeric(hue)
 					Else
 						' If the hue defname cannot be resolved, the image is still returned, just

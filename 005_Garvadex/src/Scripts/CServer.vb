@@ -857,7 +857,7 @@ Public Class CServer
         Next
 
         For Each File As System.IO.FileInfo In dOld.GetFiles("*.scp")
-            If Not (InStr(File.FullName.ToLower, "npc") Or InStr(File.FullName.ToLower, "_defs")) Then
+            If InStr(File.FullName.ToLower, "npc") = 0 And InStr(File.FullName.ToLower, "_defs") = 0 Then
                 Me.ExportAllItemsForFile(File, dNew, st)
             End If
         Next
@@ -883,9 +883,9 @@ Public Class CServer
             Dim OldID, NewID As String
             OldID = NumericToHexa(remp.oldID)
             NewID = NumericToHexa(remp.newID)
-            ' The old hex text is used as a regex pattern, and rules are applied in list order to
-            ' the already-replaced text.
-            ContentFile = System.Text.RegularExpressions.Regex.Replace(ContentFile, OldID, NewID, System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline)
+            ' Only whole IDs are replaced, and rules are applied in list order to the
+            ' already-replaced text.
+            ContentFile = System.Text.RegularExpressions.Regex.Replace(ContentFile, "\b" & OldID & "\b", NewID, System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline)
         Next
 
         If ContentFile <> ori Then
@@ -958,7 +958,7 @@ Public Class CServer
         ' Art entries store the item ID offset by &H4000, and subtracting the offset gives the ID
         ' used by TileData and DispID.
         For Each ent As CVerdataEntry In DefaultUOClient.Verdata.VerdataData
-            If ent.FileID = CVerdata.TFileID.Art Then
+            If ent.FileID = CVerdata.TFileID.Art AndAlso ent.Index >= &H4000 Then
                 Dim id As Integer = ent.Index - &H4000
                 Dim itm As Ultima.ItemData = DefaultUOClient.TileData.GetTileData(id)
                 Dim trouve As Boolean = False

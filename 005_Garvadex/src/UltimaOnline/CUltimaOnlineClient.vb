@@ -310,7 +310,8 @@ Public Class CUltimaOnlineClient
 
     Public ReadOnly Property TileData() As CTileDataInfo
         Get
-            If xTiledata Is Nothing Then
+            ' Stays Nothing while tiledata.mul is missing from Path, as RadarCol does.
+            If xTiledata Is Nothing AndAlso IO.File.Exists(Path.FullName & "\tiledata.mul") Then
                 xTiledata = New CTileDataInfo(Me)
             End If
             Return xTiledata
