@@ -18,6 +18,9 @@ Public Class frmFacultes
         End If
 
     End Sub
+    Private Sub chkViewAll_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkViewAll.CheckedChanged
+        ReloadFacList()
+    End Sub
     Private Sub InitForm()
         Me.cboFacultesGrp.DataSource = Facultes.CFacultes_grp.GetFacultes_Grp()
         Me.cboFacultesGrp.DisplayMember = "GroupName"

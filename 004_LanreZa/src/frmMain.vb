@@ -389,6 +389,14 @@ Public Class frmMain
         Dim cl As CClass = CType(trvClasses.SelectedNode.Tag, CClass)
         cl.Delete("")
         trvClasses.SelectedNode.Remove()
+        ' The deleted class and its subclasses leave the lists that Save walks.
+        Classes = Array.FindAll(Classes, Function(c As CClass)
+                                             Do Until c Is Nothing OrElse c Is cl
+                                                 c = c.Parent
+                                             Loop
+                                             Return c Is Nothing
+                                         End Function)
+        If cl.Parent IsNot Nothing Then cl.Parent.SubClasses = Array.FindAll(cl.Parent.SubClasses, Function(c As CClass) c IsNot cl)
     End Sub
 
     Private Sub lstFac_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstFac.SelectedIndexChanged

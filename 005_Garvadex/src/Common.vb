@@ -209,7 +209,7 @@ Module Common
         Str = Replace(Str, "ç", "Ã§")
         Str = Replace(Str, "ê", "Ãª")
         Str = Replace(Str, "ù", "Ã¹")
-        Str = Replace(Str, "à", "Ã ")
+        Str = Replace(Str, "à", "Ã" & ChrW(160))
         ' Double quotes are removed, not encoded.
         Str = Replace(Str, """", Nothing)
         Return Str

@@ -179,9 +179,11 @@ Public Class LanreZaTests
             End Sub)
             Fire(Main, "tlAddSubClass_Click")
             Assert.Equal({"Paladin", "Templier"}, Chevalier.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+            ' The parent's armour level reaches the new subclass too.
+            Ctl(Of NumericUpDown)(Main, "nbArmorLVL").Value = 5
             Fire(Main, "ToolStripMenuItem1_Click")
         End Sub)
-        Assert.Equal("3 3 2", Sql("SELECT CONCAT(parentuid, ' ', ArmorLvl, ' ', countParent) FROM classes WHERE name = 'Templier'"))
+        Assert.Equal("3 5 2", Sql("SELECT CONCAT(parentuid, ' ', ArmorLvl, ' ', countParent) FROM classes WHERE name = 'Templier'"))
         Assert.Equal("4:300 5:600", Sql("SELECT GROUP_CONCAT(skilluid, ':', value ORDER BY skilluid SEPARATOR ' ') FROM skillclass s JOIN classes c ON c.classuid = s.classuid WHERE c.name = 'Templier'"))
         Assert.Equal("10:2 20:1", Sql("SELECT GROUP_CONCAT(facid, ':', lvl ORDER BY facid SEPARATOR ' ') FROM facclass f JOIN classes c ON c.classuid = f.classid WHERE c.name = 'Templier'"))
     End Sub
@@ -201,6 +203,8 @@ Public Class LanreZaTests
             SelectClass(Main, "Guerrier/Chevalier")
             Fire(Main, "tlRemoveClass_Click")
             Assert.Empty(Tree(Main).Nodes(0).Nodes)
+            ' Save All writes nothing of the deleted classes again.
+            Fire(Main, "ToolStripMenuItem1_Click")
         End Sub)
         Assert.Equal("Guerrier Mage", Sql("SELECT GROUP_CONCAT(name ORDER BY classuid SEPARATOR ' ') FROM classes"))
         Assert.Equal(0L, Sql("SELECT (SELECT COUNT(*) FROM skillclass WHERE classuid > 2) + (SELECT COUNT(*) FROM facclass WHERE classid > 2)"))
@@ -277,12 +281,14 @@ Public Class LanreZaTests
     End Sub
 
     <Fact> Public Sub UpdateGroupsRewritesEveryGroup()
+        Sql("INSERT INTO facultes_grp (groupid, groupname) VALUES (3, 'Défense à distance')")
         WithMain(Sub(Main) Fire(Main, "UpdateFacultésGroupToolStripMenuItem_Click"))
-        Assert.Equal("MÃªlÃ©e Magie", Sql("SELECT GROUP_CONCAT(groupname ORDER BY groupid SEPARATOR ' ') FROM facultes_grp"))
-        Assert.Equal({"Mêlée", "Magie"}, CFacultes_grp.GetFacultes_Grp().Select(Function(g) g.GroupName).ToArray())
+        Assert.Equal("MÃªlÃ©e Magie DÃ©fense Ã" & ChrW(160) & " distance", Sql("SELECT GROUP_CONCAT(groupname ORDER BY groupid SEPARATOR ' ') FROM facultes_grp"))
+        Assert.Equal({"Mêlée", "Magie", "Défense à distance"}, CFacultes_grp.GetFacultes_Grp().Select(Function(g) g.GroupName).ToArray())
     End Sub
 
     <Fact> Public Sub ClassValuesComeDownTheTreeAndAreRaisedNeverLowered()
+        Sql("INSERT INTO Skill (id, `key`, title, defname) VALUES (25, 'Magery', 'Mage', 'skill_magery'); INSERT INTO skillclass (classuid, skilluid, value) VALUES (2, 25, 300)")
         Dim Classes As CClass() = CClass.GetClasses()
         Dim Guerrier As CClass = Classes.Single(Function(c) c.Name = "Guerrier")
         Dim Chevalier As CClass = Classes.Single(Function(c) c.Name = "Chevalier")
@@ -293,6 +299,8 @@ Public Class LanreZaTests
         ' Parrying: Paladin has none of its own and takes Chevalier's, whose own wins over Guerrier's.
         Assert.Equal({500, 600, 600}, {Guerrier(5), Chevalier(5), Paladin(5)})
         Assert.Equal(300 + 600 + 150, Paladin.GetTotalSkill(CSkill.GetSkills()))
+        ' Totals go by skill ID (Magery is 25).
+        Assert.Equal(400 + 300, Classes.Single(Function(c) c.Name = "Mage").GetTotalSkill(CSkill.GetSkills()))
         Guerrier.SetSkillValue(5, 550)
         Assert.Equal({550, 600, 600}, {Guerrier(5), Chevalier(5), Paladin(5)})
         Guerrier.SetSkillValue(5, 650)

@@ -156,8 +156,8 @@ Public Class CClass
     Public ReadOnly Property GetTotalSkill(skills As CSkill()) As Integer
         Get
             Dim total As Integer = 0
-            For i As Integer = 0 To skills.Length - 1
-                total += Me.GetSkillValue(i)
+            For Each sk As CSkill In skills
+                total += Me.GetSkillValue(sk.ID)
             Next
             Return total
         End Get
@@ -353,6 +353,7 @@ Public Class CClass
         ret.xparentuid = ClassUID
         ret.xArmorLvl = ArmorLvl
         ret.xParent = Me
+        AddSubClass(ret)
 
         ' This copies the parent's skills and feats. Values of zero or less are not carried over,
         ' since SetSkillValue skips them and SetFaculte removes them.
