@@ -42,7 +42,7 @@ Namespace Scripts
                     Try
                         Dim ColorObject As Object = World.Server.GetDefnameValue(Me.Color)
 
-                        If ColorObject Is Nothing Then
+                        If ColorObject = "" Then
                             CLog.Log(ScriptFile, 0, "Can't resolve COLOR = " & Me.Color & " on char = " & Me.BaseID)
 
                         Else
