@@ -41,6 +41,9 @@ Module Module1
 
         While (Not continuer)
             msgread = Console.ReadLine()
+            If msgread Is Nothing Then
+                Environment.Exit(0)
+            End If
             ' The whole line is lowercased, so cases must be lowercase, and the parameter reaches
             ' GetDefnameValue lowercased too.
             msgread = msgread.Trim.ToLower
@@ -101,7 +104,7 @@ Module Module1
                     sc.CharactersReport()
                 Case "t"
                     sc.TemplateReport()
-                ' This is the only way out of the loop, because continuer is never set.
+                ' Apart from end of input, this is the only way out of the loop, because continuer is never set.
                 Case "x", "exit", "quit"
                     Environment.Exit(0)
                 Case "patchverdata"
