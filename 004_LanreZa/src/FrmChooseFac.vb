@@ -62,6 +62,7 @@ Public Class FrmChooseFac
             frmNF.LoadFacultes(DirectCast(Me.cboFacultes.SelectedItem, Garvadex.MySQL.Facultes.CFacultes))
         End If
         frmNF.ShowDialog()
+        frmNF.Dispose()
     End Sub
 
 
@@ -70,6 +71,7 @@ Public Class FrmChooseFac
             ' SelectedValue is the skill's ID, since ValueMember is "ID".
             Dim frmNF As New frmFacultes(CInt(cboFacultes.SelectedValue))
             frmNF.ShowDialog()
+            frmNF.Dispose()
         End If
     End Sub
 
