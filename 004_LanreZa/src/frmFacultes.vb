@@ -62,6 +62,7 @@ Public Class frmFacultes
         ' The ID is kept before saving because ReloadFacList rebuilds the list, and this value
         ' reselects the saved ability afterwards.
         Dim xSavedIndex As Integer = CInt(txtID.Text)
+        If xFac Is Nothing Then xFac = New Facultes.CFacultes
         xFac.ID = CInt(txtID.Text)
         xFac.AdvRate = CSng(txtAdvRate.Text)
         xFac.Desc = txtDesc.Text
@@ -133,6 +134,10 @@ Public Class frmFacultes
 
     Private Sub cmdPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click
         Dim xFicHTML As Integer
+        ' The export ignores chkViewAll, so retired abilities are listed too. An ability whose
+        ' GroupId matches no group is not listed.
+        Dim xFacultes() As Facultes.CFacultes = Facultes.CFacultes.GetFacultes
+        Dim xFacGroups() As Facultes.CFacultes_grp = Facultes.CFacultes_grp.GetFacultes_Grp
         xFicHTML = FreeFile()
         ' OpenMode.Output replaces any earlier export.
         FileOpen(xFicHTML, "C:\Facultes.html", OpenMode.Output)
@@ -141,10 +146,6 @@ Public Class frmFacultes
         PrintLine(xFicHTML, "<head>")
         PrintLine(xFicHTML, "</head>")
         PrintLine(xFicHTML, "<body>")
-        ' The export ignores chkViewAll, so retired abilities are listed too. An ability whose
-        ' GroupId matches no group is not listed.
-        Dim xFacultes() As Facultes.CFacultes = Facultes.CFacultes.GetFacultes
-        Dim xFacGroups() As Facultes.CFacultes_grp = Facultes.CFacultes_grp.GetFacultes_Grp
         For Each xFacGroup As Facultes.CFacultes_grp In xFacGroups
             PrintLine(xFicHTML, "<h2>" & xFacGroup.GroupName & "</h2>")
             PrintLine(xFicHTML, "<table border=1 cellspacing=0 width=""100%"" style=""font-size: 8pt"">")
