@@ -10,6 +10,7 @@ Public Class frmGroupe
         If (DataSetFacultesGroup.Tables("facultes_grp").GetChanges IsNot Nothing) Then
             Dim aCBaseClass As New Garvadex.CBaseClass
             aCBaseClass.CnMySQL.Open()
+            Try
             Dim UpdateCommande As MySqlCommand
             UpdateCommande = New MySqlCommand("UPDATE facultes_grp SET groupname = ?groupname WHERE groupid = ?groupid", aCBaseClass.CnMySQL)
             ' These values only create the parameters; each row sets Value before the command
@@ -19,6 +20,9 @@ Public Class frmGroupe
             Dim InsertCommande As MySqlCommand
             InsertCommande = New MySqlCommand("INSERT INTO facultes_grp (groupname) VALUES (?groupname)", aCBaseClass.CnMySQL)
             InsertCommande.Parameters.AddWithValue("?groupname", "")
+            Dim DeleteCommande As MySqlCommand
+            DeleteCommande = New MySqlCommand("DELETE FROM facultes_grp WHERE groupid = ?groupid", aCBaseClass.CnMySQL)
+            DeleteCommande.Parameters.AddWithValue("?groupid", 0)
             If (DataSetFacultesGroup.Tables("facultes_grp").GetChanges(DataRowState.Added) IsNot Nothing) Then
                 Dim dr As DataRow
                 For Each dr In DataSetFacultesGroup.Tables("facultes_grp").GetChanges(DataRowState.Added).Rows
@@ -36,7 +40,16 @@ Public Class frmGroupe
                     UpdateCommande.ExecuteNonQuery()
                 Next
             End If
-            aCBaseClass.CnMySQL.Close()
+            If (DataSetFacultesGroup.Tables("facultes_grp").GetChanges(DataRowState.Deleted) IsNot Nothing) Then
+                Dim dr As DataRow
+                For Each dr In DataSetFacultesGroup.Tables("facultes_grp").GetChanges(DataRowState.Deleted).Rows
+                    DeleteCommande.Parameters("?groupid").Value = dr("groupid", DataRowVersion.Original)
+                    DeleteCommande.ExecuteNonQuery()
+                Next
+            End If
+            Finally
+                aCBaseClass.CnMySQL.Close()
+            End Try
             ' Marks rows Unchanged so the next close does not send them again; reached only if
             ' every command above succeeded.
             DataSetFacultesGroup.Tables("facultes_grp").AcceptChanges()
