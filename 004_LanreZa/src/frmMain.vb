@@ -94,10 +94,11 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' This runs on every TextChanged, including when LoadClass fills the box. It needs a selected
-    ''' node.
+    ''' This runs on every TextChanged, including when LoadClass fills the box. It does nothing
+    ''' without a selected node.
     ''' </summary>
     Public Sub Desc_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles txtDesc.TextChanged
+        If trvClasses.SelectedNode Is Nothing Then Exit Sub
         Dim c As CClass = CType(trvClasses.SelectedNode.Tag, CClass)
         Dim txt As TextBox = CType(sender, TextBox)
 
@@ -105,6 +106,7 @@ Public Class frmMain
     End Sub
 
     Public Sub Name_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If trvClasses.SelectedNode Is Nothing Then Exit Sub
         Dim c As CClass = CType(trvClasses.SelectedNode.Tag, CClass)
 
         trvClasses.SelectedNode.Text = txtName.Text
@@ -112,6 +114,7 @@ Public Class frmMain
     End Sub
 
     Public Sub txt_KeyLostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If trvClasses.SelectedNode Is Nothing Then Exit Sub
         Dim c As CClass = CType(trvClasses.SelectedNode.Tag, CClass)
         Dim txt As TextBox = CType(sender, TextBox)
 
@@ -330,6 +333,7 @@ Public Class frmMain
     End Sub
 
     Private Sub nbArmorLVL_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nbArmorLVL.ValueChanged
+        If trvClasses.SelectedNode Is Nothing Then Exit Sub
         Dim c As CClass = CType(trvClasses.SelectedNode.Tag, CClass)
 
         c.ArmorLvl = Convert.ToInt32(nbArmorLVL.Value)
@@ -349,6 +353,7 @@ Public Class frmMain
     End Sub
 
     Private Sub cmdAjouter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAjouter.Click
+        If trvClasses.SelectedNode Is Nothing Then Exit Sub
         Dim frm As New FrmChooseFac(Facultes, CType(trvClasses.SelectedNode.Tag, CClass))
 
         If frm.ShowDialog = Windows.Forms.DialogResult.OK Then
