@@ -54,7 +54,8 @@ Public Class CAnim
         mSqlCommand.Connection = mDBase.CnGarvadex
         mSqlCommand.CommandText = "SELECT ID, Intro, Titre, IsFinish, Gm, Temps From Anims"
         mDBase.CnGarvadex.Open()
-        Dim reader As SqlClient.SqlDataReader
+        Dim reader As SqlClient.SqlDataReader = Nothing
+        Try
         reader = mSqlCommand.ExecuteReader
         ' Columns are read by position, so the order must match the SELECT list. Temps is read
         ' into Date.
@@ -68,8 +69,10 @@ Public Class CAnim
             ianim.xDate = CDate(reader.Item(5))
             results.Add(ianim)
         Loop
-        reader.Close()
+        Finally
+        If reader IsNot Nothing Then reader.Close()
         mDBase.CnGarvadex.Close()
+        End Try
         Return results
     End Function
 
