@@ -10,9 +10,11 @@ Public Class CBaseMysql
 
     Public Function Implode(ByVal separator As String, ByVal tb As ArrayList) As String
         Implode = ""
+        Dim first As Boolean = True
         For Each a As String In tb
-            If Implode = "" Then
+            If first Then
                 Implode += a
+                first = False
             Else
                 Implode += separator & a
             End If
