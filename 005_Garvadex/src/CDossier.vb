@@ -28,9 +28,11 @@ Public Class CDossier
         xJoueurID = ID
         Dim Cnx As New CBaseClass
         Cnx.CnGarvadex.Open()
+        Dim Rd As SqlDataReader = Nothing
+        Try
         Dim cmdAvert As SqlCommand = New SqlCommand("SELECT [ID], [Player], [GM], [Message], [Date] FROM tblAvertissement WHERE Player = " & ID, Cnx.CnGarvadex)
         Dim cmdNote As SqlCommand = New SqlCommand("SELECT [ID], [Index], [Note], [Date], [GMNom] FROM Dossier WHERE [Index] = " & ID, Cnx.CnGarvadex)
-        Dim Rd As SqlDataReader = cmdAvert.ExecuteReader
+        Rd = cmdAvert.ExecuteReader
         While Rd.Read
             Dim Tmp As New CAvert
             Tmp.ID = Rd("ID")
@@ -54,7 +56,10 @@ Public Class CDossier
             Notes.Add(Tmp)
         End While
         Rd.Close()
-        Cnx.CnGarvadex.Close()
+        Finally
+            If Rd IsNot Nothing Then Rd.Close()
+            Cnx.CnGarvadex.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -88,12 +93,15 @@ Public Class CDossier
 
         Dim Cnx As New CBaseClass
         Cnx.CnGarvadex.Open()
+        Try
         Dim Cmd As SqlCommand = New SqlCommand("INSERT INTO Dossier ([Index], Note, GMNom) VALUES (@Index, @Note, @GmNom)", Cnx.CnGarvadex)
         Cmd.Parameters.AddWithValue("@Index", Me.xJoueurID)
         Cmd.Parameters.AddWithValue("@Note", Note)
         Cmd.Parameters.AddWithValue("@GMNom", GMNom)
         Cmd.ExecuteNonQuery()
-        Cnx.CnGarvadex.Close()
+        Finally
+            Cnx.CnGarvadex.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -103,12 +111,15 @@ Public Class CDossier
 
         Dim Cnx As New CBaseClass
         Cnx.CnGarvadex.Open()
+        Try
         Dim Cmd As SqlCommand = New SqlCommand("INSERT INTO tblAvertissement (GM, Message, Player) VALUES (@GM, @Message, @Player)", Cnx.CnGarvadex)
         Cmd.Parameters.AddWithValue("@GM", GMNom)
         Cmd.Parameters.AddWithValue("@Message", Note)
         Cmd.Parameters.AddWithValue("@Player", Me.xJoueurID)
         Cmd.ExecuteNonQuery()
-        Cnx.CnGarvadex.Close()
+        Finally
+            Cnx.CnGarvadex.Close()
+        End Try
 
     End Sub
 
