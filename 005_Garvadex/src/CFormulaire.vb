@@ -72,14 +72,18 @@ Public Class Cformulaire
                 Dim CnBase As CBaseClass = New CBaseClass
                 Dim CMyCommand As New SqlCommand("SELECT Cote From FormulaireNote WHERE FormulaireID = @FormulaireID", CnBase.CnGarvadex)
                 CMyCommand.Parameters.AddWithValue("@FormulaireID", ID)
+                Dim CReader As SqlDataReader = Nothing
                 CnBase.CnGarvadex.Open()
-                Dim CReader As SqlDataReader = CMyCommand.ExecuteReader()
-                While CReader.Read()
-                    GetNotes += CSng(CReader(0))
-                    nb += 1
-                End While
-                CReader.Close()
-                CnBase.CnGarvadex.Close()
+                Try
+                    CReader = CMyCommand.ExecuteReader()
+                    While CReader.Read()
+                        GetNotes += CSng(CReader(0))
+                        nb += 1
+                    End While
+                Finally
+                    If CReader IsNot Nothing Then CReader.Close()
+                    CnBase.CnGarvadex.Close()
+                End Try
 
                 ' With no rating the result is -1, not 0; ratings 3, 4 and 5 give 12 / 3 = 4.
                 If nb > 0 Then
