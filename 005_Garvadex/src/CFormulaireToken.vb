@@ -59,10 +59,13 @@ Public Class CFormulaireToken
         CMyCommand.Parameters.AddWithValue("@TeamTypeID", teamtype)
         'Ouvre la connection
         CnBase.CnGarvadex.Open()
-        'renvoie nbr de champs touchés. > 0 = au moins 1 enregistrement
-        CMyCommand.ExecuteNonQuery()
-        'Fermer la connection
-        CnBase.CnGarvadex.Close()
+        Try
+            'renvoie nbr de champs touchés. > 0 = au moins 1 enregistrement
+            CMyCommand.ExecuteNonQuery()
+        Finally
+            'Fermer la connection
+            CnBase.CnGarvadex.Close()
+        End Try
 
         ' MyURL is joined directly to "/AcceptForm.aspx", so it must be the site root without a
         ' trailing slash.
