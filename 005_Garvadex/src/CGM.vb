@@ -108,6 +108,7 @@ Public Class CGM
         End Get
         Set(ByVal Value As Integer)
             xFK_TeamType = Value
+            xnPLevel = 0
         End Set
     End Property
 
@@ -192,7 +193,7 @@ Public Class CGM
         Dim xGM As CGM = Nothing
         Dim dta As DataSet = New DataSet
         Dim CnGarvadex As New CBaseClass
-        Dim daGarvadex As New SqlDataAdapter(SQL_SELECT & " WHERE Login like @Login", CnGarvadex.CnGarvadex)
+        Dim daGarvadex As New SqlDataAdapter(SQL_SELECT & " WHERE Login = @Login", CnGarvadex.CnGarvadex)
         daGarvadex.SelectCommand.Parameters.AddWithValue("@Login", Login)
         daGarvadex.Fill(dta)
         For Each r As DataRow In dta.Tables(0).Rows
@@ -285,7 +286,7 @@ Public Class CGM
 
     Public Shared Function CompteExiste(ByVal nomcompte As String) As Boolean
         Dim CnGarvadex As New CBaseClass
-        Dim CmdainsererInscription As New SqlCommand("SELECT COUNT(*) From tblTeamMember where Login like @Login", CnGarvadex.CnGarvadex)
+        Dim CmdainsererInscription As New SqlCommand("SELECT COUNT(*) From tblTeamMember where Login = @Login", CnGarvadex.CnGarvadex)
         CmdainsererInscription.Parameters.AddWithValue("@Login", nomcompte)
         CnGarvadex.CnGarvadex.Open()
         Dim Exist As Integer
@@ -333,7 +334,7 @@ Public Class CGM
         Dim cmd As New SqlClient.SqlCommand("", bdd.CnGarvadex)
         Dim LastValues As CGM = Nothing
         If IsNew Then
-            cmd.CommandText = SQL_INSERT
+            cmd.CommandText = SQL_INSERT & "; SELECT CAST(SCOPE_IDENTITY() AS int)"
         Else
             LastValues = CGM.GetFromIndex(xIndex)
             cmd.CommandText = SQL_UPDATE
@@ -351,19 +352,21 @@ Public Class CGM
         cmd.Parameters.AddWithValue("@Mission", xMission & "")
         cmd.Parameters.AddWithValue("@Pays", xPays & "")
         cmd.Parameters.AddWithValue("@IsDisabled", xIsDisabled)
-        cmd.Connection.Open()
-        cmd.ExecuteNonQuery()
-
         'we need to create account and set proper things...
         Dim Srv As New CSphereAccount
+        cmd.Connection.Open()
+        Try
+        Dim newId As Object = cmd.ExecuteScalar()
+
         If IsNew Then
             cmd.Parameters.Clear()
-            cmd.CommandText = "SELECT MAX(PK_TeamMember) FROM tblTeamMember"
-            xIndex = cmd.ExecuteScalar
+            xIndex = CInt(newId)
             Srv.CreateAccount(Me.Login, Me.xPassword, Me.nPlevel)
             SendConfirmByMail()
         End If
-        cmd.Connection.Close()
+        Finally
+            cmd.Connection.Close()
+        End Try
 
         If Not LastValues Is Nothing Then
             If LastValues.IsDisabled <> IsDisabled OrElse LastValues.nPlevel <> nPlevel Then Srv.SetAccountState(Login, IsDisabled, False, nPlevel)
