@@ -177,12 +177,18 @@ Public Class CGMGroup
         cmd.Parameters.AddWithValue("@ID", ID)
         cmd.Connection = GarvadexObj.CnGarvadex
         cmd.Connection.Open()
-        rd = cmd.ExecuteReader()
-        While rd.Read
-            Name = rd.Item("TeamType_NomM") & ", " & rd.Item("TeamType_NomF")
-        End While
-        rd.Close()
-        cmd.Connection.Close()
+        Try
+            rd = cmd.ExecuteReader()
+            Try
+                While rd.Read
+                    Name = rd.Item("TeamType_NomM") & ", " & rd.Item("TeamType_NomF")
+                End While
+            Finally
+                rd.Close()
+            End Try
+        Finally
+            cmd.Connection.Close()
+        End Try
         Return Name
     End Function
 
@@ -201,17 +207,24 @@ Public Class CGMGroup
                              GarvadexObj.CnGarvadex)
         cmd.Parameters.AddWithValue("@FK_TeamType", PK_TeamType)
         cmd.Connection.Open()
-        Dim rd As SqlDataReader = cmd.ExecuteReader()
-        While rd.Read()
-            Dim Desc As S_GMDescription
-            Desc.ID = rd(0)
-            Desc.Desc = rd(1)
-            ' Grows the array by one per row: length 2 becomes 3 and the new last slot takes the
-            ' row.
-            ReDim Preserve arr(arr.Length)
-            arr(UBound(arr)) = Desc
-        End While
-        cmd.Connection.Close()
+        Try
+            Dim rd As SqlDataReader = cmd.ExecuteReader()
+            Try
+                While rd.Read()
+                    Dim Desc As S_GMDescription
+                    Desc.ID = rd(0)
+                    Desc.Desc = rd(1)
+                    ' Grows the array by one per row: length 2 becomes 3 and the new last slot takes the
+                    ' row.
+                    ReDim Preserve arr(arr.Length)
+                    arr(UBound(arr)) = Desc
+                End While
+            Finally
+                rd.Close()
+            End Try
+        Finally
+            cmd.Connection.Close()
+        End Try
         Return arr
     End Function
 
@@ -302,7 +315,7 @@ Public Class CGMGroup
         cmd.Connection = GarvadexObj.CnGarvadex
 
         If IsNew Then
-            cmd.CommandText = SQL_INSERT
+            cmd.CommandText = SQL_INSERT & "; SELECT CAST(SCOPE_IDENTITY() AS int)"
         Else
             oldGroup = CGMGroup.GetGroup(PK_TeamType)
             cmd.CommandText = _
@@ -313,7 +326,7 @@ Public Class CGMGroup
                 "TeamType_IsShow = @TeamType_IsShow, " & _
                 "nHueID = @nHueID " & _
                 "WHERE PK_TeamType = @PK_TeamType"
-            ' Only the update needs the key; on insert the database assigns it.
+            ' The update passes the key in; on insert the database assigns it.
             cmd.Parameters.AddWithValue("@PK_TeamType", PK_TeamType)
         End If
         cmd.Parameters.AddWithValue("@TeamType_NomM", xTeamType_NomM)
@@ -323,15 +336,16 @@ Public Class CGMGroup
         cmd.Parameters.AddWithValue("@nHueID", xnHueID)
 
         cmd.Connection.Open()
-        cmd.ExecuteNonQuery()
-        If IsNew Then
-            ' Cleared because the key query takes no parameters. The highest key is then taken as
-            ' the key of the row just inserted.
-            cmd.Parameters.Clear()
-            cmd.CommandText = "SELECT MAX(PK_TeamType) from tblTeamType"
-            xPK_TeamType = cmd.ExecuteScalar
-        End If
-        cmd.Connection.Close()
+        Try
+            If IsNew Then
+                ' The insert returns the key of the row it just added.
+                xPK_TeamType = cmd.ExecuteScalar()
+            Else
+                cmd.ExecuteNonQuery()
+            End If
+        Finally
+            cmd.Connection.Close()
+        End Try
 
         ' Mise à jour des accès 
         Dim sa As New CSphereAccount
