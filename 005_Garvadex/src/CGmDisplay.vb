@@ -24,7 +24,8 @@ Public Class CGmDisplay
         cmdQueGm.Connection = bsCom.CnGarvadex
         cmdQueGm.CommandText = "SELECT g.TeamType_NomM, g.TeamType_NomF, t.NickName, t.Sexe, t.PK_TeamMember, t.IsDisabled FROM tblTeamMember t INNER JOIN tblTeamType g ON t.FK_TeamType = g.PK_TeamType ORDER BY t.IsDisabled, t.PK_TeamMember"
         cmdQueGm.Connection.Open()
-        Dim drGm As SqlDataReader = cmdQueGm.ExecuteReader
+        Try
+        Using drGm As SqlDataReader = cmdQueGm.ExecuteReader
         Do Until Not drGm.Read
             'create a new Gmdisplay for every result found.
             Dim GmDisplay As New CGmDisplay
@@ -39,8 +40,10 @@ Public Class CGmDisplay
             ReDim Preserve GmDisp(UBound(GmDisp) + 1)
             GmDisp(UBound(GmDisp)) = GmDisplay
         Loop
-        drGm.Close()
-        cmdQueGm.Connection.Close()
+        End Using
+        Finally
+            cmdQueGm.Connection.Close()
+        End Try
 
         'return list of GMs.
         Return GmDisp
