@@ -14,7 +14,8 @@ Public Class CInscription
         "(prenom, nom, age, email, comm, pays, ville, " & _
         "sexe, compte, pass, new, isblocked, datesend, race, perso, gmid, cbackground, bGarvadexAware) " & _
         "VALUES (@prenom, @nom, @age, @email, @comm, @pays, @ville," & _
-        "@sexe, @compte, @pass, @new, @isblocked, @datesend, @race, @perso, @gmid, @cbackground, @bGarvadexAware)"
+        "@sexe, @compte, @pass, @new, @isblocked, @datesend, @race, @perso, @gmid, @cbackground, @bGarvadexAware); " & _
+        "SELECT CAST(SCOPE_IDENTITY() AS int)"
 
     Private Const SQL_UPDATE As String = "UPDATE insc SET " & _
         "prenom = @prenom, nom = @nom, age = @age, " & _
@@ -111,6 +112,8 @@ Public Class CInscription
                     Return ""
                 Case RaceID.Elevorne
                     Return "Élévorne"
+                Case RaceID.Histrion
+                    Return "Histrion"
                 Case RaceID.Indarion
                     Return "Indarion"
                 Case RaceID.Landolor
@@ -229,8 +232,11 @@ Public Class CInscription
                     Dim cmBG As New SqlCommand("SELECT cbackground FROM insc WHERE [Index] = @Index", cnBG.CnGarvadex)
                     cmBG.Parameters.AddWithValue("@Index", Index)
                     cmBG.Connection.Open()
-                    xBG = String.Concat(cmBG.ExecuteScalar(), "").Trim
-                    cmBG.Connection.Close()
+                    Try
+                        xBG = String.Concat(cmBG.ExecuteScalar(), "").Trim
+                    Finally
+                        cmBG.Connection.Close()
+                    End Try
                 End If
 
                 Return xBG.Replace(vbCrLf, "<br />")
@@ -313,7 +319,7 @@ Public Class CInscription
         Dim result As CInscription = Nothing
         Dim cnC As New CBaseClass
         Dim dsTmp As New DataSet
-        Dim daTmp As New SqlDataAdapter(SQL_SELECT & " WHERE [compte] LIKE @compte", cnC.CnGarvadex)
+        Dim daTmp As New SqlDataAdapter(SQL_SELECT & " WHERE [compte] = @compte", cnC.CnGarvadex)
         daTmp.SelectCommand.Parameters.AddWithValue("@compte", Compte)
         daTmp.Fill(dsTmp)
 
@@ -431,7 +437,7 @@ Public Class CInscription
 #Region "FONCTION STATIC SUR UN JOUEUR"
     Public Shared Function CompteExiste(ByVal Compte As String) As Boolean
         Dim cn As New CBaseClass
-        Dim cm As New SqlCommand("SELECT isnull(COUNT(*),0) FROM insc WHERE Compte like @Compte", cn.CnGarvadex)
+        Dim cm As New SqlCommand("SELECT isnull(COUNT(*),0) FROM insc WHERE Compte = @Compte", cn.CnGarvadex)
         cm.Parameters.AddWithValue("@Compte", Compte)
         cm.Connection.Open()
         Dim result As Object = cm.ExecuteScalar()
@@ -592,12 +598,22 @@ Public Class CInscription
         c.Parameters.AddWithValue("@race", xRace)
         c.Parameters.AddWithValue("@perso", String.Concat(xPerso, ""))
         c.Parameters.AddWithValue("@gmid", xGMID)
-        c.Parameters.AddWithValue("@cbackground", BG)
+        Dim bgValue As String = BG
+        If xBG Is Nothing Then Throw New InvalidOperationException("Background non chargé pour l'inscription " & xIndex)
+        c.Parameters.AddWithValue("@cbackground", bgValue)
         c.Parameters.AddWithValue("@bGarvadexAware", Me.bGarvadexAware)
 
+        Dim newIndex As Object = Nothing
         c.Connection.Open()
-        c.ExecuteNonQuery()
-        c.Connection.Close()
+        Try
+            If IsNew Then
+                newIndex = c.ExecuteScalar()
+            Else
+                c.ExecuteNonQuery()
+            End If
+        Finally
+            c.Connection.Close()
+        End Try
 
 #Region "CRÉATION DU COMPTE SI IL FAUT"
         Dim cSphere As New CSphereAccount()
@@ -635,7 +651,7 @@ Public Class CInscription
             Dim cmail As New CMail()
             cmail.Send(Me.Email, "Confirmation d'inscription", Message, False)
 
-            xIndex = GetLastInscID()
+            xIndex = CInt(newIndex)
             xIsNew = False
         End If
 
