@@ -8,7 +8,7 @@ Public Class CJpeg
     ''' Loads the file at source and writes it as JPEG to dest.
     ''' </summary>
     Public Sub ConvertToJPG(ByVal [source] As String, ByVal dest As String, ByVal exportquality As Byte)
-        Dim b As Bitmap = New Bitmap(source)
+        Using b As Bitmap = New Bitmap(source)
         Dim myEncoderParameters As New EncoderParameters()
 
         Dim myEncoderParameter As EncoderParameter
@@ -37,6 +37,7 @@ Public Class CJpeg
             b.Save(dest, oImageCodecInfo, myEncoderParameters)
 
         End If
+        End Using
 
     End Sub
 
@@ -86,6 +87,8 @@ Public Class CJpeg
         ' The size passed is one pixel larger than the target, so the drawing runs past the right
         ' and bottom edges and the excess is clipped.
         destinationGraphic.DrawImage(sourceImage, 0, 0, destinationImage.Width + 1, destinationImage.Height + 1)
+        destinationGraphic.Dispose()
+        sourceImage.Dispose()
 
         Return destinationImage
     End Function
