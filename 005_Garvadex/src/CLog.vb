@@ -94,6 +94,7 @@ Public Class CLog
             cmd.Parameters.AddWithValue("@Temps", Date.Now.AddDays(-7))
         End If
 
+        Try
         bdd.CnGarvadex.Open()
         recordset = cmd.ExecuteReader
         While recordset.Read
@@ -114,7 +115,9 @@ Public Class CLog
             lRet(UBound(lRet)) = l
         End While
 
+        Finally
         bdd.CnGarvadex.Close()
+        End Try
 
         Return lRet
     End Function
@@ -208,6 +211,7 @@ Public Class CLog
 
         End If
 
+        Try
         Dim cmd As New SqlCommand("INSERT into tblLoginLog (Compte, IP, Action, Description, isPlayer) VALUES (@Compte, @IP, @Action, @Description, @isPlayer)", Cn.CnGarvadex)
         cmd.Parameters.AddWithValue("@Compte", Compte)
         cmd.Parameters.AddWithValue("@IP", IPAdress)
@@ -216,10 +220,12 @@ Public Class CLog
         cmd.Parameters.AddWithValue("@isPlayer", IsPlayer)
         cmd.ExecuteNonQuery()
 
+        Finally
         If Not ConnectionisAlreadyOpened Then
             Cn.CnGarvadex.Close()
 
         End If
+        End Try
 
     End Sub
 
