@@ -78,10 +78,10 @@ Public Class CSphereAccount
 
     Public Function _RefreshAccount() As Boolean
         Dim success As Boolean = True
+        Dim sqlcmd As SqlCommand = Nothing
+        Dim sqlreader As SqlDataReader = Nothing
         Try
             Dim mysql As New CBaseMysql
-            Dim sqlcmd As SqlCommand
-            Dim sqlreader As SqlDataReader
             Dim ArUpdated As New ArrayList
             Dim BaseGarvadex As New CBaseClass
             sqlcmd = New SqlCommand("SELECT ID, Login, Password, IsBlocked, IsJailed, Plevel FROM AccountsUpdate", BaseGarvadex.CnGarvadex)
@@ -135,7 +135,7 @@ Public Class CSphereAccount
                 End Try
             End While
             sqlreader.Close()
-            If success Then
+            If ArUpdated.Count > 0 Then
                 Dim imploded As String = mysql.Implode(",", ArUpdated)
                 If (imploded <> "") Then
                     sqlcmd.CommandText = "DELETE FROM AccountsUpdate WHERE ID IN (" & imploded & ")"
@@ -144,7 +144,12 @@ Public Class CSphereAccount
             End If
             sqlcmd.Connection.Close()
         Catch ex As Exception
+            Dim Mail As New CMail()
+            Mail.Send("admin@mail.example", "Erreur refresh insc #4", "Erreur sur serveur " & S.Url & ".<br />" & ex.ToString, True)
             success = False
+        Finally
+            If sqlreader IsNot Nothing Then sqlreader.Close()
+            If sqlcmd IsNot Nothing Then sqlcmd.Connection.Close()
         End Try
 
         Return success
@@ -182,9 +187,12 @@ Public Class CSphereAccount
             sqlcmd.Parameters.AddWithValue("@Plevel", CInt(plevel))
         End If
 
-        sqlcmd.Connection.Open()
-        sqlcmd.ExecuteNonQuery()
-        sqlcmd.Connection.Close()
+        Try
+            sqlcmd.Connection.Open()
+            sqlcmd.ExecuteNonQuery()
+        Finally
+            sqlcmd.Connection.Close()
+        End Try
     End Sub
 
 End Class
