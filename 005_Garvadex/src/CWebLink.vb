@@ -43,8 +43,11 @@ Public Class CWebLink
         Command.Parameters.AddWithValue("@Name", t.Name)
         Command.Parameters.AddWithValue("@ID", t.ID)
         Base.CnGarvadex.Open()
-        Command.ExecuteNonQuery()
-        Base.CnGarvadex.Close()
+        Try
+            Command.ExecuteNonQuery()
+        Finally
+            Base.CnGarvadex.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' Returns Nothing when no row has this ID. A NULL URL_Link or URL_Name fails the
@@ -58,14 +61,18 @@ Public Class CWebLink
         Command.Connection = Base.CnGarvadex
         Command.Parameters.AddWithValue("@ID", linkid)
         Base.CnGarvadex.Open()
-        Dim Reader As SqlClient.SqlDataReader = Command.ExecuteReader
-        While Reader.Read
-            Link = New CWebLink
-            Link.ID = Reader(0)
-            Link.Link = Reader(1)
-            Link.Name = Reader(2)
-        End While
-        Base.CnGarvadex.Close()
+        Try
+            Using Reader As SqlClient.SqlDataReader = Command.ExecuteReader
+                While Reader.Read
+                    Link = New CWebLink
+                    Link.ID = Reader(0)
+                    Link.Link = Reader(1)
+                    Link.Name = Reader(2)
+                End While
+            End Using
+        Finally
+            Base.CnGarvadex.Close()
+        End Try
         Return Link
     End Function
     ''' <summary>
@@ -79,18 +86,22 @@ Public Class CWebLink
         Command.CommandText = "SELECT PK_WebLink, URL_Link, URL_Name from tblWebLink"
         Command.Connection = Base.CnGarvadex
         Base.CnGarvadex.Open()
-        Dim Reader As SqlClient.SqlDataReader = Command.ExecuteReader
-        While Reader.Read
-            Dim Link As New CWebLink
-            Link.ID = Reader(0)
-            Link.Link = Reader(1)
-            Link.Name = Reader(2)
-            ' Grows the array by one per row. Three rows pass through lengths 1, 2 and 3, and
-            ' each ReDim copies the array.
-            ReDim Preserve links(links.Length)
-            links(UBound(links)) = Link
-        End While
-        Base.CnGarvadex.Close()
+        Try
+            Using Reader As SqlClient.SqlDataReader = Command.ExecuteReader
+                While Reader.Read
+                    Dim Link As New CWebLink
+                    Link.ID = Reader(0)
+                    Link.Link = Reader(1)
+                    Link.Name = Reader(2)
+                    ' Grows the array by one per row. Three rows pass through lengths 1, 2 and 3, and
+                    ' each ReDim copies the array.
+                    ReDim Preserve links(links.Length)
+                    links(UBound(links)) = Link
+                End While
+            End Using
+        Finally
+            Base.CnGarvadex.Close()
+        End Try
         Return links
     End Function
     Public Shared Sub DeleteLink(ByVal linkid As Integer)
@@ -100,8 +111,11 @@ Public Class CWebLink
         Command.Connection = Base.CnGarvadex
         Command.Parameters.AddWithValue("@ID", linkid)
         Command.Connection.Open()
-        Command.ExecuteNonQuery()
-        Command.Connection.Close()
+        Try
+            Command.ExecuteNonQuery()
+        Finally
+            Command.Connection.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' Parameters bind by name, so the name-first argument order does not have to follow the
@@ -115,8 +129,11 @@ Public Class CWebLink
         Command.Parameters.AddWithValue("@link", link)
         Command.Parameters.AddWithValue("@name", name)
         Command.Connection.Open()
-        Command.ExecuteNonQuery()
-        Command.Connection.Close()
+        Try
+            Command.ExecuteNonQuery()
+        Finally
+            Command.Connection.Close()
+        End Try
     End Sub
 
 End Class
