@@ -183,7 +183,7 @@ Public Class CAccount
     ''' Level and Plevel both read and write this one field, which starts at 1.
     ''' </summary>
     Private xPlevel As Byte = 1
-    Private xPriv As Short
+    Private xPriv As Integer
     Private xT2A As Boolean
     Private xTotalConnectTime As Integer
 
@@ -276,7 +276,7 @@ Public Class CAccount
     End Property
     Public Property FirstIP() As String
         Get
-            Return xFirstIP.ToString
+            Return xFirstIP
         End Get
         Set(ByVal value As String)
             xFirstIP = value
