@@ -332,6 +332,10 @@ Namespace Scripts
                         End If
 
                         'Une autre Based ID.
+                        If ItemDef.ID = "" Then
+                            System.Console.WriteLine("Erreur, impossible de trouvé le ID de l'item : " & Me.BaseID & " -> (" & ComputeID & ")")
+                            Exit Sub
+                        End If
                         ComputeID = ItemDef.ID
                     End If
                     [Continue] += 1
@@ -359,8 +363,8 @@ Namespace Scripts
 
             Dim I As Integer
             ' Each line starting with "tag" is copied into Tags. Removal waits until after the
-            ' loop, because changing Lines inside For Each would break the enumeration. Only the
-            ' last matching index is removed.
+            ' loop, because changing Lines inside For Each would break the enumeration. Every
+            ' matching line is then removed, from the end backward.
             For Each LineTag In Evt.Lines
                 If Left(LineTag.ToLower.Trim, 3) = "tag" Then
                     Dim TagValue As String = GetTagValueInLine(LineTag)
@@ -371,8 +375,12 @@ Namespace Scripts
                 I += 1
             Next
 
-            'Remove last line of tag
-            If LineTagIndex >= 0 Then Evt.Lines.RemoveAt(LineTagIndex)
+            'Remove lines of tag
+            If LineTagIndex >= 0 Then
+                For J As Integer = Evt.Lines.Count - 1 To 0 Step -1
+                    If Left(CStr(Evt.Lines(J)).ToLower.Trim, 3) = "tag" Then Evt.Lines.RemoveAt(J)
+                Next
+            End If
         End If
 
 
@@ -424,6 +432,8 @@ Namespace Scripts
         If Me.xSound <> "" Then Output.Add("sound=" & Me.xSound)
         If Me.xResLevel <> "" Then Output.Add("reslevel=" & Me.xResLevel)
         If Me.xResdisphue <> "" Then Output.Add("resdisphue=" & Me.xResdisphue)
+        If Me.xresdispdnhue <> "" Then Output.Add("resdispdnhue=" & Me.xresdispdnhue)
+        If Me.xResDispdnid <> "" Then Output.Add("resdispdnid=" & Me.xResDispdnid)
 
         If Me.xDam <> "" Then Output.Add("dam=" & Me.xDam)
         If Me.xArmor <> "" Then Output.Add("armor=" & Me.xArmor)
