@@ -34,8 +34,8 @@ Namespace Scripts
 				cmd.Parameters.AddWithValue("?skill", Skill)
 				cmd.ExecuteNonQuery()
 				cmd.Parameters.Clear()
-				' The new row id is read back as the largest id in the table.
-				cmd.CommandText = "SELECT max(id) FROM craft_categories;"
+				' The new row id is read back as the last id inserted on this connection.
+				cmd.CommandText = "SELECT LAST_INSERT_ID();"
 				xID = CType(cmd.ExecuteScalar, Integer)
 				cmd.Dispose()
 			End If
