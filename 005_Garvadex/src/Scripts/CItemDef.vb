@@ -60,8 +60,8 @@ Public Class CItemDef : Inherits CObjBase
 		' A blank or whitespace-only Resources value yields Nothing rather than an empty array,
 		' and nothing is cached for it.
 		If xResources.Trim = "" Then Return Nothing
-		' The parsed list is cached on first success and kept. Setting Resources afterwards does
-		' not rebuild it, because the setter never clears xResourcesList.
+		' The parsed list is cached on first success and kept until Resources is set again,
+		' because the setter clears xResourcesList.
 		If xResourcesList Is Nothing = False Then Return xResourcesList
 
 		Dim resourceList(-1) As CItemResource
@@ -167,6 +167,7 @@ Public Class CItemDef : Inherits CObjBase
         End Get
         Set(ByVal Value As String)
             xResources = Value
+            xResourcesList = Nothing
         End Set
     End Property
 
@@ -846,7 +847,7 @@ Public Class CItemDef : Inherits CObjBase
                 DispID = HexaToNumeric(ID)
             Else
                 ' A named ID is followed through other definitions' IDs until one has a numeric
-                ' BaseID. The chain stops after 10 hops so that a cycle cannot loop forever.
+                ' BaseID or ID. The chain stops after 10 hops so that a cycle cannot loop forever.
                 Dim retID As String = ID
                 Dim i As Integer = 0
                 Dim citem As CItemDef
@@ -865,6 +866,10 @@ Public Class CItemDef : Inherits CObjBase
                     retID = citem.ID
                     i += 1
                 Loop Until IsHexaDecimal(retID) OrElse IsNumeric(retID) OrElse i >= 10
+                If IsHexaDecimal(retID) OrElse IsNumeric(retID) Then
+                    DispID = HexaToNumeric(retID)
+                    Return
+                End If
                 ' DispID is not reset at the start, so a value from an earlier call suppresses
                 ' this message.
                 If DispID = 0 Then
