@@ -24,8 +24,8 @@ Namespace Scripts
 				cmd.Parameters.AddWithValue("?name", Name)
 				cmd.ExecuteNonQuery()
 				cmd.Parameters.Clear()
-				' The new row id is read back as the largest id in the table.
-				cmd.CommandText = "SELECT MAX(id) FROM craft_subcategory"
+				' The new row id is read back as this connection's last inserted id.
+				cmd.CommandText = "SELECT LAST_INSERT_ID()"
 				ID = CType(cmd.ExecuteScalar, Integer)
 				cmd.Dispose()
 			End If
