@@ -315,7 +315,7 @@ Namespace Scripts
 
 		''' <summary>
 		''' Splits a script line into a key and a value. The key is letters, digits and dots up to
-		''' the first space or '='. For example "TAG.Owner = 5" gives key "TAG.Owner" and value "5".
+		''' the first space, tab or '='. For example "TAG.Owner = 5" gives key "TAG.Owner" and value "5".
 		''' </summary>
 		Public Sub r_WriteVal(ByVal line As String, ByVal linenumber As Integer)
 
@@ -327,7 +327,7 @@ Namespace Scripts
 				If (Char.IsLetter(c) OrElse Char.IsNumber(c) OrElse c = ".") AndAlso IsTag Then
 					DefVal &= c.ToString 'add to this command
 				Else
-					If (c = " " OrElse c = "=") And IsTag Then
+					If (c = " " OrElse c = ControlChars.Tab OrElse c = "=") And IsTag Then
 						IsTag = False 'ignore type
 					Else
 						' Leading spaces, tabs and '=' after the separator are dropped. Once a
