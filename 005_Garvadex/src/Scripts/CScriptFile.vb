@@ -66,7 +66,7 @@ Public Class CScriptFileException
     Inherits Exception
 
     Public Sub New(ByVal ScriptFile As CScriptFile, ByVal Line As Integer, ByVal Message As String)
-        MyBase.New()
+        MyBase.New(String.Format("{0} ({1}, line {2})", Message, If(ScriptFile IsNot Nothing AndAlso ScriptFile.FullPath IsNot Nothing, ScriptFile.FullPath.FullName, ""), Line))
     End Sub
 End Class
 End Namespace
