@@ -75,6 +75,7 @@ Public Class CScriptFileReader
 
         h = FreeFile()
         FileOpen(h, FilePath, OpenMode.Input)
+        Try
 
         Do While Not EOF(h)
             sIn = LineInput(h)
@@ -260,9 +261,9 @@ Public Class CScriptFileReader
                     If sFirstPartLow = "on" Then
                         part = ePart.ObjEvent
                         Dim CEv As New CEvent
-                        ' This drops the first three characters of the raw line, the "on" keyword
+                        ' This drops the first three characters of the trimmed line, the "on" keyword
                         ' and the one character after it, and keeps the rest as the event name.
-                        CEv.Name = sIn.Substring(3, Len(sIn) - 3) 'Name
+                        CEv.Name = Mid(sIn.Trim, 4) 'Name
                         itm.Events.Add(CEv)
                     Else
                         ' Once an "on" line is seen, part stays ObjEvent until the next header.
@@ -301,7 +302,7 @@ Public Class CScriptFileReader
                     If sFirstPartLow = "on" Then
                         part = ePart.ObjEvent
                         Dim CEv As New CEvent
-                        CEv.Name = sIn.Substring(3, Len(sIn) - 3) 'Name
+                        CEv.Name = Mid(sIn.Trim, 4) 'Name
                         Skill.Events.Add(CEv)
                     Else
                         If part = ePart.ObjEvent Then
@@ -322,7 +323,7 @@ Public Class CScriptFileReader
                     If sFirstPartLow = "on" Then
                         part = ePart.ObjEvent
                         Dim CEv As New CEvent
-                        CEv.Name = sIn.Substring(3, Len(sIn) - 3) 'Name
+                        CEv.Name = Mid(sIn.Trim, 4) 'Name
                         SkillClass.Events.Add(CEv)
                     Else
                         If part = ePart.ObjEvent Then
@@ -343,7 +344,7 @@ Public Class CScriptFileReader
                     If sFirstPartLow = "on" Then
                         part = ePart.ObjEvent
                         Dim CEv As New CEvent
-                        CEv.Name = sIn.Substring(3, Len(sIn) - 3) 'Name
+                        CEv.Name = Mid(sIn.Trim, 4) 'Name
                         Area.Events.Add(CEv)
                     Else
                         If part = ePart.ObjEvent Then
@@ -364,7 +365,7 @@ Public Class CScriptFileReader
                     If sFirstPartLow = "on" Then
                         part = ePart.ObjEvent
                         Dim CEv As New CEvent
-                        CEv.Name = sIn.Substring(3, Len(sIn) - 3) 'Name
+                        CEv.Name = Mid(sIn.Trim, 4) 'Name
                         SkillMenu.Events.Add(CEv)
                     Else
                         If part = ePart.ObjEvent Then
@@ -385,7 +386,7 @@ Public Class CScriptFileReader
                     If sFirstPartLow = "on" Then
                         part = ePart.ObjEvent
                         Dim CEv As New CEvent
-                        CEv.Name = sIn.Substring(3, Len(sIn) - 3) 'Name
+                        CEv.Name = Mid(sIn.Trim, 4) 'Name
                         Ch.Events.Add(CEv)
                     Else
                         If part = ePart.ObjEvent Then
@@ -430,7 +431,9 @@ Public Class CScriptFileReader
 
         Loop
 
-        FileClose(h)
+        Finally
+            FileClose(h)
+        End Try
         ' This stores the last section's object when the file ends without "[eof]". After an
         ' "[eof]" exit, nothing is pending any more.
         FlushObjBuffer(i)      'End Function If any...
