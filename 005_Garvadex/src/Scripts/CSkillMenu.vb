@@ -13,7 +13,7 @@ Namespace Scripts
 			' A Nothing value is treated as an empty string.
 			If Value Is Nothing Then Value = ""
 			If Events.Count = 0 Then
-				Name = Value
+				Me.Name = Value
 			End If
 		End Sub
 	End Class
