@@ -36,8 +36,10 @@ Public Class CWorld
         xWeight = CShort(X / 8)
         ReDim Sectors(xWeight, xHeight)
 
-        For Each sect As CSector In Sectors
-            sect = New CSector
+        For i As Integer = 0 To xWeight
+            For j As Integer = 0 To xHeight
+                Sectors(i, j) = New CSector
+            Next
         Next
 
         Server = Serv
@@ -108,6 +110,7 @@ Public Class CWorld
 
         Dim UserFile As Integer = FreeFile()
         FileOpen(UserFile, path, OpenMode.Input)
+        Try
 
         While Not EOF(UserFile)
             Dim ln As String = LineInput(UserFile).Trim
@@ -161,7 +164,7 @@ Public Class CWorld
                     Case "serial" : WorldItems.Serial = Common.HexaToNumeric(cv.Value)
                     Case "attr" : WorldItems.Attr = Common.HexaToNumeric(cv.Value)
 
-                    Case "cont" : WorldItems.Color = cv.Value
+                    Case "cont" : WorldItems.Cont = Common.HexaToNumeric(cv.Value)
                     Case "color" : WorldItems.Color = cv.Value
 
                     Case "dispid" : WorldItems.DispID = cv.Value
@@ -170,7 +173,10 @@ Public Class CWorld
             End If
         End While
 
+        If Not (WorldItems Is Nothing) Then WorldItem.Add(WorldItems) : WorldItems = Nothing
+        Finally
         FileClose(UserFile)
+        End Try
 
     End Sub
 
