@@ -28,6 +28,7 @@ Public Class CWorldSave
 
         FileN = FreeFile()
         FileOpen(FileN, FilePath, OpenMode.Input)
+        Try
         Do While Not EOF(FileN)
             ' Double quotes are stripped from every line before anything else, so no stored value
             ' contains them.
@@ -89,7 +90,9 @@ Public Class CWorldSave
                     End If
             End Select
         Loop
-        FileClose(FileN)
+        Finally
+            FileClose(FileN)
+        End Try
         ' The last record has no header after it, so it is added here, after the loop.
         If Not Aitem Is Nothing Then
             CWorldItemArray.Add(Aitem)
