@@ -216,7 +216,7 @@ Public Class CMainMessage
         cmd.Connection = bdd.CnGarvadex
 
         If IsNew Then
-            cmd.CommandText = SQL_INSERT
+            cmd.CommandText = SQL_INSERT & "; SELECT CAST(SCOPE_IDENTITY() AS int)"
         Else
             cmd.CommandText = SQL_UPDATE
             ' Only the update statement has the @cmsgid parameter.
@@ -233,8 +233,15 @@ Public Class CMainMessage
         cmd.Parameters.AddWithValue("@bdisabled", bdisabled)
 
         cmd.Connection.Open()
-        cmd.ExecuteNonQuery()
-        cmd.Connection.Close()
+        Try
+            If IsNew Then
+                xcmsgid = CInt(cmd.ExecuteScalar())
+            Else
+                cmd.ExecuteNonQuery()
+            End If
+        Finally
+            cmd.Connection.Close()
+        End Try
 
         xIsSaved = True
     End Sub
