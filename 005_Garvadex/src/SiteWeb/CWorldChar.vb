@@ -31,7 +31,9 @@ Public Class CWorldChar
         Dim Command As New SqlClient.SqlCommand("SELECT ID, UID, Account, Color, P, Title, OStr, OInt, ODex, Str, Int, Dex, Name, Race from WorldChar WHERE ID = @ID", Base.CnGarvadex)
         Command.Parameters.AddWithValue("@ID", ID)
         Base.CnGarvadex.Open()
-        Dim Reader As SqlClient.SqlDataReader = Command.ExecuteReader
+        Dim Reader As SqlClient.SqlDataReader = Nothing
+        Try
+        Reader = Command.ExecuteReader
         While Reader.Read
             WorldChar = New CWorldChar
             WorldChar.ID = Reader(0)
@@ -83,7 +85,10 @@ Public Class CWorldChar
         End While
         Reader.Close()
 
-        Base.CnGarvadex.Close()
+        Finally
+            If Reader IsNot Nothing Then Reader.Close()
+            Base.CnGarvadex.Close()
+        End Try
         Return WorldChar
 
     End Function
@@ -98,7 +103,9 @@ Public Class CWorldChar
         Dim Command As New SqlClient.SqlCommand("SELECT ID, UID, Account, Color, P, Title, OStr, OInt, ODex, Str, Int, Dex, Name, Race from WorldChar WHERE Account like @Account", Base.CnGarvadex)
         Command.Parameters.AddWithValue("@Account", Account)
         Base.CnGarvadex.Open()
-        Dim Reader As SqlClient.SqlDataReader = Command.ExecuteReader
+        Dim Reader As SqlClient.SqlDataReader = Nothing
+        Try
+        Reader = Command.ExecuteReader
         While Reader.Read
             ReDim Preserve Chars(Chars.Length)
             Chars(UBound(Chars)) = New CWorldChar
@@ -118,8 +125,10 @@ Public Class CWorldChar
             Chars(UBound(Chars)).Race = Reader(13)
         End While
 
-        Reader.Close()
-        Base.CnGarvadex.Close()
+        Finally
+            If Reader IsNot Nothing Then Reader.Close()
+            Base.CnGarvadex.Close()
+        End Try
         Return Chars
 
     End Function
