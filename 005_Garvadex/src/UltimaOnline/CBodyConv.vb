@@ -14,6 +14,7 @@ Public Class CBodyConv
         Dim FreeFileHandle As Integer = FreeFile()
 
         Call FileOpen(FreeFileHandle, Fch.FullName, OpenMode.Input, OpenAccess.Default, OpenShare.Default)
+        Try
         Dim Line As String = ""
         Dim Seperator() As Char = {ControlChars.Tab, " "c}
         Dim Temp() As String
@@ -37,6 +38,7 @@ Public Class CBodyConv
             End While
             ' Everything after # is a comment, even in the middle of a line.
             If Line.IndexOf("#"c) >= 0 Then Line = Line.Substring(0, Line.IndexOf("#"c))
+            Line = Line.TrimEnd(Seperator)
             ' Only rows whose first character is a digit are kept, so indented rows are skipped
             ' too.
             If Line <> "" AndAlso (Not Line.StartsWith("#")) AndAlso IsNumeric(Line(0)) Then
@@ -53,7 +55,9 @@ Public Class CBodyConv
             End If
         End While
 
+        Finally
         FileClose(FreeFileHandle)
+        End Try
     End Sub
     Public Sub New(ByVal UoDir As CUltimaOnlineClient)
         Dim FileName As IO.FileInfo = New IO.FileInfo(UoDir.Path.FullName & "\bodyconv.def")
