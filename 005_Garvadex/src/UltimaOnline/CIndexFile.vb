@@ -41,12 +41,16 @@ Namespace UltimaOnline
             Dim Data() As Byte
             Dim CurIndex As TIndex
             FileIndex = FreeFile()
-            FileOpen(FileIndex, xUltimaOnlineClient.Path.FullName & "\" & FileIndex, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+            FileOpen(FileIndex, xUltimaOnlineClient.Path.FullName & "\" & MulFile, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
             For Each CurIndex In Index
-                ReDim Data(CurIndex.Length - 1)
-                Seek(FileIndex, CurIndex.LookUp)
-                FileGet(FileIndex, Data)
-                ReDim Preserve xData(xData.Length)
+                If CurIndex.LookUp < 0 Then
+                    Data = New Byte() {}
+                Else
+                    ReDim Data(CurIndex.Length - 1)
+                    Seek(FileIndex, CurIndex.LookUp + 1)
+                    FileGet(FileIndex, Data)
+                End If
+                ReDim Preserve xData(If(xData Is Nothing, 0, xData.Length))
                 xData(UBound(xData)) = Data
             Next
             FileClose(FileIndex)
