@@ -154,9 +154,9 @@ Namespace UltimaOnline
             Dim _nx As Integer = NewSize.Width \ 8
             Dim _ny As Integer = NewSize.Height \ 8
             Dim fsR As System.IO.FileStream = New System.IO.FileStream(xFile.FullName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-            ' OpenOrCreate does not truncate, so an existing, longer target keeps its old bytes
-            ' past the new end. The same holds for the two statics targets.
-            Dim fsW As System.IO.FileStream = New System.IO.FileStream(TargetPath.FullName & "\map0.mul", IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
+            ' Create truncates an existing target, so no old bytes remain past the new end.
+            ' The same holds for the two statics targets.
+            Dim fsW As System.IO.FileStream = New System.IO.FileStream(TargetPath.FullName & "\map0.mul", IO.FileMode.Create, IO.FileAccess.Write)
             Dim bw As System.IO.BinaryWriter = New System.IO.BinaryWriter(fsW)
             Dim br As System.IO.BinaryReader = New System.IO.BinaryReader(fsR)
             Dim Bloque() As Byte
@@ -187,8 +187,8 @@ Namespace UltimaOnline
             'Tendre que coger el mul y el idx y leer en ordenes secuencial.. por bloques bloque a bloque de 12 bytes...
             Dim fsSI As IO.FileStream = New System.IO.FileStream(File.Directory.FullName & "\staidx0.mul", IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             Dim fsSR As IO.FileStream = New System.IO.FileStream(File.Directory.FullName & "\statics0.mul", IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-            Dim fsSW As IO.FileStream = New System.IO.FileStream(TargetPath.FullName & "\staidx0.mul", IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
-            Dim fsSW2 As IO.FileStream = New System.IO.FileStream(TargetPath.FullName & "\statics0.mul", IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
+            Dim fsSW As IO.FileStream = New System.IO.FileStream(TargetPath.FullName & "\staidx0.mul", IO.FileMode.Create, IO.FileAccess.Write)
+            Dim fsSW2 As IO.FileStream = New System.IO.FileStream(TargetPath.FullName & "\statics0.mul", IO.FileMode.Create, IO.FileAccess.Write)
             Dim bSW As System.IO.BinaryWriter = New System.IO.BinaryWriter(fsSW)
             Dim bSR As System.IO.BinaryReader = New System.IO.BinaryReader(fsSI)
             Dim bSW2 As System.IO.BinaryWriter = New System.IO.BinaryWriter(fsSW2)
