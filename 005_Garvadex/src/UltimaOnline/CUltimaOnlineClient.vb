@@ -71,18 +71,18 @@ Public Class CUltimaOnlineClient
             If IsKingdomReborn Then
                 ' CreateSubKey makes the key if it is absent. Writing under HKLM needs
                 ' administrator rights, otherwise it throws.
-                My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_KR_x86)
+                CloseKey(My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_KR_x86))
                 reg = My.Computer.Registry.LocalMachine.OpenSubKey(UORegPath_KR_x86, True)
             Else
-                My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_UOML_x86)
+                CloseKey(My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_UOML_x86))
                 reg = My.Computer.Registry.LocalMachine.OpenSubKey(UORegPath_UOML_x86, True)
             End If
         Else
             If IsKingdomReborn Then
-                My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_KR_x64)
+                CloseKey(My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_KR_x64))
                 reg = My.Computer.Registry.LocalMachine.OpenSubKey(UORegPath_KR_x64, True)
             Else
-                My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_UOML_x64)
+                CloseKey(My.Computer.Registry.LocalMachine.CreateSubKey(UORegPath_UOML_x64))
                 reg = My.Computer.Registry.LocalMachine.OpenSubKey(UORegPath_UOML_x64, True)
             End If
         End If
@@ -92,10 +92,17 @@ Public Class CUltimaOnlineClient
             reg.SetValue("StartExePath", Dir.FullName & "\uo.exe")
             reg.SetValue("PatchExePath", Dir.FullName & "\uopatch.exe")
             reg.SetValue("ExePath", Dir.FullName & "\client.exe")
+            reg.Close()
             ' Path changes only when the key could be opened.
             xPath = Dir
         End If
 
+    End Sub
+
+    Private Sub CloseKey(ByVal key As RegistryKey)
+        If key IsNot Nothing Then
+            key.Close()
+        End If
     End Sub
 
     Private Function GetDefaultUoPath() As String
@@ -492,7 +499,7 @@ Public Class CUltimaOnlineClient
                                 ' the band, and the entry keeps its index.
                                 If NewGumpID = gumpid Then
                                     RaiseEvent Message(Me, New ClientMessageEventArgs("ERROR: Too many gumps with simple anim *********************************"))
-                                    E.Lookup -= 1
+                                    E.Lookup = -1
                                 Else
                                     ' The companion gump 10000 above moves with it, so moving
                                     ' 50010 to 50020 turns entry 60010 into 60020.
@@ -514,7 +521,7 @@ Public Class CUltimaOnlineClient
                                 Next
                                 If NewGumpID = gumpid Then
                                     RaiseEvent Message(Me, New ClientMessageEventArgs("ERROR: Too many gumps with complex anim *********************************"))
-                                    E.Lookup -= 1
+                                    E.Lookup = -1
                                 Else
                                     For Each ReplacementE As CVerdataEntry In SrcMulFiles.Verdata.VerdataData
                                         If ReplacementE.FileID = CVerdata.TFileID.GumpArt AndAlso ReplacementE.Index = gumpid + 10000 Then
