@@ -16,13 +16,13 @@ Namespace UltimaOnline
         End Property
         Public Function Seek(ByVal index As Integer, ByRef length As Integer, ByRef extra As Integer, ByRef patched As Boolean) As System.IO.Stream
             If index < 0 OrElse index >= m_Index.Length Then
-                length = extra = 0
+                length = 0 : extra = 0
                 patched = False
                 Return Nothing
             End If
             Dim entry As Entry3D = m_Index(index)
             If entry.lookup < 0 Then
-                length = extra = 0
+                length = 0 : extra = 0
                 patched = False
                 Return Nothing
             End If
@@ -34,7 +34,7 @@ Namespace UltimaOnline
                 Return Verdata.Stream
             End If
             If m_Stream Is Nothing Then
-                length = extra = 0
+                length = 0 : extra = 0
                 patched = False
                 Return Nothing
             End If
@@ -43,7 +43,7 @@ Namespace UltimaOnline
             Return m_Stream
         End Function
         Public Sub New(ByVal idxFile As String, ByVal mulFile As String, ByVal length As Integer, ByVal file As Integer)
-            m_Index = New Entry3D(length) {}
+            m_Index = New Entry3D(length - 1) {}
             Dim i As Integer
             Dim idxPath As String = Client.GetFilePath(idxFile)
             Dim mulPath As String = Client.GetFilePath(mulFile)
