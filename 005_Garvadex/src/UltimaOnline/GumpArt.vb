@@ -33,6 +33,7 @@ Namespace UltimaOnline
         Private Sub LoadIndex()
             Dim fs As New IO.FileStream(xUoClient.Path.FullName & "\gumpidx.mul", System.IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             Dim br As New System.IO.BinaryReader(fs)
+            Try
             ReDim xGumpEntries(65534)
             Dim Entry As CGumpArtEntry
             For i As Integer = 0 To 65534
@@ -42,7 +43,9 @@ Namespace UltimaOnline
                 Entry.Extra = br.ReadInt32
                 xGumpEntries(i) = Entry
             Next
-            fs.Close()
+            Finally
+                fs.Close()
+            End Try
         End Sub
         Public Sub New(ByVal UltimaOnlineClient As CUltimaOnlineClient)
             xUoClient = UltimaOnlineClient
