@@ -171,11 +171,12 @@ Public Class CQuestion
         Dim questions As CQuestion() = {}
         Dim cnBase As CBaseClass = New CBaseClass()
         Dim cmdSql As SqlCommand = New SqlCommand()
-        Dim ardr As SqlDataReader
+        Dim ardr As SqlDataReader = Nothing
         Dim qID As Integer
         'Load all the IDs for the questions (both intelligence and text based questions)
         cmdSql.Connection = cnBase.CnGarvadex
         cnBase.CnGarvadex.Open()
+        Try
         cmdSql.CommandText = "SELECT nquestionid FROM [qtQuestion] WHERE bisactive = 1 AND bistextqt = 0"
         ardr = cmdSql.ExecuteReader()
         While ardr.Read
@@ -199,8 +200,8 @@ Public Class CQuestion
             ' and the loop draws again.
             Do Until arrChosenIntQuestions.Count = 10
                 ' Rnd lies in [0, 1), so the scaled value is an index from 0 to Count - 1. With 25
-                ' ids, Rnd = 0.5 gives CInt(12.0) = 12.
-                Dim ri As Integer = CInt(Rnd() * (arrIntQuestions.Count - 1))
+                ' ids, Rnd = 0.5 gives Int(12.5) = 12.
+                Dim ri As Integer = CInt(Int(Rnd() * arrIntQuestions.Count))
                 qID = arrIntQuestions.Item(ri)
                 If Not arrChosenIntQuestions.Contains(qID) Then
                     arrChosenIntQuestions.Add(qID)
@@ -214,7 +215,7 @@ Public Class CQuestion
             arrChosenTxtQuestions = arrTxtQuestions
         Else
             Do Until arrChosenTxtQuestions.Count = 3
-                Dim rt As Integer = CInt(Rnd() * (arrTxtQuestions.Count - 1))
+                Dim rt As Integer = CInt(Int(Rnd() * arrTxtQuestions.Count))
                 qID = arrTxtQuestions.Item(rt)
                 If Not arrChosenTxtQuestions.Contains(qID) Then
                     arrChosenTxtQuestions.Add(qID)
@@ -278,7 +279,10 @@ Public Class CQuestion
             End While
             ardr.Close()
         Next
-        cnBase.CnGarvadex.Close()
+        Finally
+            If ardr IsNot Nothing Then ardr.Close()
+            cnBase.CnGarvadex.Close()
+        End Try
         Return questions
     End Function
 
