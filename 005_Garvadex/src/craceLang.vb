@@ -61,8 +61,11 @@ Public Class CRaceLang
         cmdSql.Parameters.AddWithValue("@cdef", def)
         cmdSql.Connection = cnBase.CnGarvadex
         cmdSql.Connection.Open()
-        cmdSql.ExecuteNonQuery()
-        cmdSql.Connection.Close()
+        Try
+            cmdSql.ExecuteNonQuery()
+        Finally
+            cmdSql.Connection.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -92,19 +95,23 @@ Public Class CRaceLang
         cmdSql.Parameters.AddWithValue("@craceid", craceid)
         cmdSql.Connection = cnBase.CnGarvadex
         cmdSql.Connection.Open()
-        Dim ardr As SqlDataReader = cmdSql.ExecuteReader()
-        While ardr.Read()
-            Dim r As CRaceLang = New CRaceLang()
-            r.cdefid = ardr(0)
-            r.cmot = ardr(1)
-            r.cdef = ardr(2)
-            ' craceid is copied from the argument because the query does not select it.
-            r.craceid = craceid
-            ReDim Preserve rl(If(rl Is Nothing, 0, rl.Length))
-            rl(rl.Length - 1) = r
-        End While
-        ardr.Close()
-        cmdSql.Connection.Close()
+        Dim ardr As SqlDataReader = Nothing
+        Try
+            ardr = cmdSql.ExecuteReader()
+            While ardr.Read()
+                Dim r As CRaceLang = New CRaceLang()
+                r.cdefid = ardr(0)
+                r.cmot = ardr(1)
+                r.cdef = ardr(2)
+                ' craceid is copied from the argument because the query does not select it.
+                r.craceid = craceid
+                ReDim Preserve rl(If(rl Is Nothing, 0, rl.Length))
+                rl(rl.Length - 1) = r
+            End While
+        Finally
+            If ardr IsNot Nothing Then ardr.Close()
+            cmdSql.Connection.Close()
+        End Try
         Return rl
     End Function
 
