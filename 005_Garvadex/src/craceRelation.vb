@@ -63,23 +63,26 @@ Public Class CRaceRelation
         Dim cnBase As CBaseClass = New CBaseClass()
         Dim cmdSql As SqlCommand = New SqlCommand()
         cmdSql.Connection = cnBase.CnGarvadex
-        cmdSql.CommandText = "SELECT COUNT(*) FROM [RacesRelations] WHERE rtrim(craceid1) like @craceid1 AND rtrim(craceid2) like @craceid2"
+        cmdSql.CommandText = "SELECT COUNT(*) FROM [RacesRelations] WHERE rtrim(craceid1) = @craceid1 AND rtrim(craceid2) = @craceid2"
         ' These two parameters are added before the count and stay on the command, so the
         ' following UPDATE or INSERT reuses them.
         cmdSql.Parameters.AddWithValue("@craceid1", raceid1)
         cmdSql.Parameters.AddWithValue("@craceid2", raceid2)
         cmdSql.Connection.Open()
-        Dim ncount As Integer = cmdSql.ExecuteScalar
-        If (ncount > 0) Then
-            cmdSql.CommandText = "UPDATE RacesRelations SET nvalue = @nvalue, trelation = @trelation WHERE rtrim(craceid1) like @craceid1 AND rtrim(craceid2) like @craceid2"
-        Else
-            cmdSql.CommandText = "INSERT INTO RacesRelations (craceid1, craceid2, nvalue, trelation) VALUES (@craceid1, @craceid2, @nvalue, @trelation)"
-        End If
-        ' These are added only after the count query, which does not reference them.
-        cmdSql.Parameters.AddWithValue("@nvalue", nvalue)
-        cmdSql.Parameters.AddWithValue("@trelation", desc)
-        cmdSql.ExecuteNonQuery()
-        cmdSql.Connection.Close()
+        Try
+            Dim ncount As Integer = cmdSql.ExecuteScalar
+            If (ncount > 0) Then
+                cmdSql.CommandText = "UPDATE RacesRelations SET nvalue = @nvalue, trelation = @trelation WHERE rtrim(craceid1) = @craceid1 AND rtrim(craceid2) = @craceid2"
+            Else
+                cmdSql.CommandText = "INSERT INTO RacesRelations (craceid1, craceid2, nvalue, trelation) VALUES (@craceid1, @craceid2, @nvalue, @trelation)"
+            End If
+            ' These are added only after the count query, which does not reference them.
+            cmdSql.Parameters.AddWithValue("@nvalue", nvalue)
+            cmdSql.Parameters.AddWithValue("@trelation", desc)
+            cmdSql.ExecuteNonQuery()
+        Finally
+            cmdSql.Connection.Close()
+        End Try
     End Sub
 
     ''' <summary>
