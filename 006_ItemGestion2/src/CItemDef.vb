@@ -771,7 +771,7 @@ Partial Public Class CItemDef
     Public Shared Sub InitItemsDispID(ByVal scpFiles As ArrayList)
         For Each scpFile As CScriptFile In scpFiles
             For Each Item As CItemDef In scpFile.Items
-                Dim newID As Integer
+                Dim newID As Integer = 0
 
                 If Not Item.ID Is Nothing Then
                     ' An ID that passes IsHexaDecimal is parsed as hex, even when it is also
