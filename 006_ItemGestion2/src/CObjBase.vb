@@ -69,9 +69,9 @@ Public MustInherit Class CObjBase
     Public Function GetEvent(ByVal EventName As String) As CEvent
         EventName = EventName.ToLower
         For Each ev As CEvent In Me.Events
-            ' Unlike IsEventDefined, the stored name is not trimmed here. Returns Nothing when no
+            ' As in IsEventDefined, the stored name is trimmed here. Returns Nothing when no
             ' event matches.
-            If ev.Name.ToLower = EventName Then
+            If ev.Name.ToLower.Trim = EventName Then
                 Return ev
             End If
         Next
