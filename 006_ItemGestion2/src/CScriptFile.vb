@@ -26,6 +26,7 @@ Public Class CScriptFile
     Public Sub Load()
         Dim fnum As Integer = FreeFile()
         FileOpen(fnum, FullPath.FullName, OpenMode.Input)
+        Try
         Dim nline As Integer
         While Not EOF(fnum)
             Dim line As String = LineInput(fnum)
@@ -69,7 +70,7 @@ Public Class CScriptFile
                     If Left(trimmedline, 3) = "on=" Then
                         part = ePart.ItemDefEvent
                         Dim ev As New CEvent
-                        ev.Name = line.Substring(3, Len(line) - 3)
+                        ev.Name = line.Trim.Substring(3, Len(line.Trim) - 3)
                         itm.Events.Add(ev)
 
                     Else
@@ -89,7 +90,7 @@ Public Class CScriptFile
                     If Left(trimmedline, 3) = "on=" Then
                         part = ePart.CharDefEvent
                         Dim ev As New CEvent
-                        ev.Name = line.Substring(3, Len(line) - 3)
+                        ev.Name = line.Trim.Substring(3, Len(line.Trim) - 3)
                         Ch.Events.Add(ev)
 
                     Else
@@ -103,14 +104,14 @@ Public Class CScriptFile
                         End If
                     End If
                 End If
-                ' The constant name runs up to the later of the first space and the first "=". For
+                ' The constant name runs up to the first space, tab or "=", whichever comes first. For
                 ' example, "dmg_low 5" gives name "dmg_low" and value "5".
                 If part = ePart.Defname And trimmedline <> "" Then
-                    Dim idx As Integer = line.Trim.Replace(vbTab, "").IndexOf(" "c)
-                    Dim idx2 As Integer = line.Trim.Replace(vbTab, "").IndexOf("=")
+                    Dim idx As Integer = line.Trim.Replace(vbTab, " ").IndexOf(" "c)
+                    Dim idx2 As Integer = line.Trim.Replace(vbTab, " ").IndexOf("=")
                     If idx >= 0 Or idx2 >= 0 Then
                         Dim dn As New CDefname
-                        If idx2 > idx Then idx = idx2
+                        If idx2 >= 0 And (idx < 0 Or idx2 < idx) Then idx = idx2
                         dn.Name = line.Trim.Substring(0, idx)
                         dn.Value = Me.GetValueAfter(dn.Name, line)
                         DefName.Add(dn)
@@ -118,7 +119,9 @@ Public Class CScriptFile
                 End If
             End If
         End While
-        FileClose(fnum)
+        Finally
+            FileClose(fnum)
+        End Try
         ' The last definition has no bracket after it, so it is added here once the file is
         ' closed.
         If Not Me.itm Is Nothing Then
