@@ -15,11 +15,25 @@ Public Class CScriptObj
         Expression = RemoveTabs(Expression)
         While InStr(Expression, "(") <> 0
 
-            Dim tmp As String = Eval(Expression.Substring(Expression.LastIndexOf("("), Expression.IndexOf(")")))
-            Expression = Expression.Replace(Expression.Substring(Expression.LastIndexOf("("), Expression.IndexOf(")")), tmp)
+            Dim tmp As String = Eval(Expression.Substring(Expression.LastIndexOf("(") + 1, Expression.IndexOf(")", Expression.LastIndexOf("(")) - Expression.LastIndexOf("(") - 1))
+            Expression = Expression.Replace(Expression.Substring(Expression.LastIndexOf("("), Expression.IndexOf(")", Expression.LastIndexOf("(")) - Expression.LastIndexOf("(") + 1), tmp)
         End While
         While InStr(Expression, "*") Or InStr(Expression, "/") Or InStr(Expression, "+") Or InStr(Expression, "-") Or InStr(Expression, "&~") Or InStr(Expression, "|")
             Dim arr() As String = Expression.Split("*")
+            Dim opPos As Integer = -1
+            Dim op As String = ""
+            For Each o As String In New String() {"|", "&~", "+", "-", "*", "/"}
+                Dim p As Integer = Expression.LastIndexOf(o)
+                If p > 0 AndAlso "*/+-|~&".IndexOf(Expression(p - 1)) < 0 Then
+                    opPos = p
+                    op = o
+                    Exit For
+                End If
+            Next
+            If opPos > 0 Then
+                Expression = CStr(Operation(Nothing, Expression.Substring(0, opPos), op, Expression.Substring(opPos + op.Length)))
+            End If
+            Exit While
 
         End While
         If IsHexaDecimal(Expression) Then
@@ -294,7 +308,7 @@ pb:
     ''' </summary>
     Public Function LastNameOfLine(ByVal line As String) As String
         Dim idx As Integer = line.LastIndexOf(" ")
-        line = line.Substring(idx)
+        If idx >= 0 Then line = line.Substring(idx)
         idx = 0
         If InStr(line, "'") Then
             idx = line.LastIndexOf("'")
@@ -324,6 +338,7 @@ pb:
         Line = RemoveComments(Line.Trim)
         Dim nline As String = Line.ToLower
         Dim pos As Integer = nline.IndexOf(Word.ToLower)
+        If pos < 0 Then Return ""
         Line = Line.Substring(pos + Len(Word), Len(Line) - (pos + Len(Word)))
         first = True
         Dim c As Char
