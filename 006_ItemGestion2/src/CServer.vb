@@ -74,7 +74,7 @@ Public Class CServer
     ''' <summary>
     ''' The steps depend on each other. Display IDs are built from the cleaned scripts, and statics
     ''' are replaced after the world save is loaded. The constructor then blocks in Listen and only
-    ''' leaves through Environment.Exit or an exception.
+    ''' leaves through Environment.Exit, an exception or the end of console input.
     ''' </summary>
     Public Sub New(ByVal ServerName As String)
         MyBase.New()
@@ -147,6 +147,7 @@ Public Class CServer
 
         Do While Not End_
             cmd = System.Console.ReadLine
+            If cmd Is Nothing Then Exit Do
             ' Lowercased, so the upper-case letters shown in the help also match.
             cmd = cmd.Trim.ToLower
 
@@ -183,6 +184,9 @@ Public Class CServer
 
     Private Sub ExportOreItems()
         sConsole.Log("Exporting Items...")
+        ItemsOre.Clear()
+        ItemsWear.Clear()
+        NewItems.Clear()
 
         For Each xFile As CScriptFile In ScpFiles
             For Each xItem As CItemDef In xFile.Items
@@ -230,13 +234,15 @@ Public Class CServer
                         End If
 
                         xNewItem.Resources = xNewItem.Resources.Replace("ingot_fer", "ingot_" & xBase.ToLower)
+                        xNewItem.Resources = xNewItem.Resources.Replace("ingot_iron", "ingot_" & xBase.ToLower)
                         ' Skillmake is a comma list of space-separated words. The word holding a
                         ' dot is taken as the skill value, and only the last such word across the
                         ' list is kept.
-                        Dim ListSkillMake As String() = xNewItem.Skillmake.Split(",")
+                        Dim ListSkillMake As String() = New String() {}
+                        If Not xNewItem.Skillmake Is Nothing Then ListSkillMake = xNewItem.Skillmake.Split(",")
                         Dim skillName As String
                         Dim xDev As Single
-                        Dim xRange As String
+                        Dim xRange As String = ""
                         For Each skillName In ListSkillMake
                             Dim vars As String() = skillName.Trim.Split(Chr(32))
                             Dim var As String
@@ -254,7 +260,8 @@ Public Class CServer
                             Next
                         Next
                         ' The required skill is capped at 100.0.
-                        If xDev >= 100 Then
+                        If xRange = "" Then
+                        ElseIf xDev >= 100 Then
                             xNewItem.Skillmake = xNewItem.Skillmake.Replace(xRange, "100.0")
                         Else
                             ' Keeps one decimal through an integer round of xDev * 10. A whole
@@ -272,7 +279,7 @@ Public Class CServer
                         If xNewItem.Armor.Trim <> "" And xNewItem.Armor.Trim <> "0" Then
                             ' Armor scales by Defense percent. For example, armor 30 with Defense
                             ' 120 gives 36.
-                            xNewItem.Armor = CInt(xOre.Tag0("Defense")) / 100 * CInt(xNewItem.Armor.Trim)
+                            xNewItem.Armor = CInt(CInt(xOre.Tag0("Defense")) / 100 * CInt(xNewItem.Armor.Trim))
                         End If
                         If xColor.Trim <> "" Then
                             ' The colour travels in a tag until the file is written, where it is
