@@ -64,9 +64,9 @@ Public Class CVerdata
 
         Dim index As Integer
         Dim tmpData As TVerdataInfo
-        ' 0 To xEntriesCount runs count + 1 times, so VerdataData must hold at least count + 1
+        ' 0 To xEntriesCount - 1 runs count times, so VerdataData must hold at least count
         ' entries.
-        For index = 0 To xEntriesCount
+        For index = 0 To xEntriesCount - 1
             tmpData = VerdataData(index)
             FilePut(FileHandle, tmpData)
         Next
@@ -91,7 +91,7 @@ Public Class CVerdata
         FileGet(FileHandle, xEntriesCount)
 
         Dim index As Integer
-        For index = 0 To xEntriesCount
+        For index = 0 To xEntriesCount - 1
             Dim tmpData As New TVerdataInfo
             FileGet(FileHandle, tmpData)
 
