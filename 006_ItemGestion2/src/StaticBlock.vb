@@ -115,9 +115,9 @@ Partial Public Class CStaticBlock
                     Seek(StaticsHandle, tmpSectorDataLocation + 1)
                     Dim i As Long
 
-                    ' The loop runs Scale \ 7 + 1 times, e.g. 14 bytes gives 3 reads of 7 bytes
+                    ' The loop runs Scale \ 7 times, e.g. 14 bytes gives 2 reads of 7 bytes
                     ' (2+1+1+1+2).
-                    For i = 0 To tmpSectorDataScale \ 7
+                    For i = 0 To tmpSectorDataScale \ 7 - 1
                         ' Grows Items by one per entry; Items must already be an array, not
                         ' Nothing, or reading Length throws.
                         ReDim Preserve return_val(curSector).Items(return_val(curSector).Items.Length)
@@ -197,7 +197,7 @@ Partial Public Class CStaticBlock
 
         Seek(Handle, tmpSectorDataLocation + 1)
         Dim i As Long
-        For i = 0 To tmpSectorDataScale \ 7
+        For i = 0 To tmpSectorDataScale \ 7 - 1
             ReDim Preserve finalData(finalData.Length)
             Dim item As Integer = UBound(finalData)
             finalData(item) = New CStaticBlock
@@ -224,8 +224,9 @@ Partial Public Class CStaticBlock
         FileOpen(staticHandle, CServer.PathUO & "\Statics0.mul", OpenMode.Binary)
 
         Dim staticNewHandle As Integer = FreeFile()
-        ' Output goes to Statics0.new and Statics0.mul is left as it is; Binary mode does not
-        ' truncate an existing Statics0.new.
+        ' Output goes to Statics0.new and Statics0.mul is left as it is; an existing
+        ' Statics0.new is removed first, since Binary mode does not truncate it.
+        If File.Exists(CServer.PathUO & "\Statics0.new") Then File.Delete(CServer.PathUO & "\Statics0.new")
         FileOpen(staticNewHandle, CServer.PathUO & "\Statics0.new", OpenMode.Binary)
 
         Dim tmpBlock As StaticBlock
