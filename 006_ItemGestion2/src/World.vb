@@ -139,5 +139,6 @@ Partial Public Class CWorld
 
 ErrHdl:
         sConsole.DEBUG_ERR(Err.Description)
+        If FileHandle <> 0 Then FileClose(FileHandle)
     End Sub
 End Class
