@@ -100,7 +100,7 @@ Public Class CClass
     ''' repeat, the last match wins.
     ''' </summary>
     Public Function Tag0(ByVal TagName As String) As Object
-        Dim v0 As String = CStr(0)
+        Dim v0 As String = ""
         TagName = TagName.ToLower
         For Each t As CTag In Tags
             If t.Name.ToLower = TagName Then v0 = t.Value
@@ -208,8 +208,8 @@ Public Class CChardef
     End Function
     Public Sub Fix()
         Dim e As CEvent = GetEvent("@Create")
-        Dim line, remove_line As Integer
-        remove_line = -1
+        Dim line As Integer
+        Dim remove_lines As New ArrayList
         If e IsNot Nothing Then
             For Each s2 As String In e.Lines
                 ' Any trimmed line whose first three letters are "tag", in any case, counts as a
@@ -218,13 +218,15 @@ Public Class CChardef
                     Dim val As String = GetTagValueInLine(s2)
                     Dim tag As String = GetTagNameInLine(s2)
                     SetTagValue(tag, val)
-                    remove_line = line
+                    remove_lines.Add(line)
                 End If
                 line += 1
             Next
             ' Lines are removed only after the For Each ends, because changing an ArrayList while
             ' enumerating it throws.
-            If remove_line >= 0 Then e.Lines.RemoveAt(remove_line)
+            For r As Integer = remove_lines.Count - 1 To 0 Step -1
+                e.Lines.RemoveAt(CInt(remove_lines(r)))
+            Next
         End If
         ' Every event line is trimmed and given two leading spaces, so lines under each ON= header
         ' come out evenly indented.
