@@ -34,9 +34,9 @@ Public Class CItemCategory
             cm.Parameters.Add("?skill", Skill)
             cm.ExecuteNonQuery()
             cm.Parameters.Clear()
-            ' The new id is read back as the highest id in the table, so this relies on the insert
-            ' just made being the latest row.
-            cm.CommandText = "SELECT max(id) FROM craft_categories;"
+            ' The new id is read back with LAST_INSERT_ID(), which gives the id generated
+            ' by the insert just made on this connection.
+            cm.CommandText = "SELECT LAST_INSERT_ID();"
             xID = cm.ExecuteScalar()
             cm.Dispose()
         End If
