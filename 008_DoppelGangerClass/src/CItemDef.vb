@@ -176,6 +176,7 @@
         End Get
         Set(ByVal Value As String)
             Me.xResources = Value
+            Me.xResourcesList = Nothing
         End Set
     End Property
     Public Property Type() As String
@@ -423,6 +424,7 @@
         End Get
         Set(ByVal Value As String)
             Me.xSkillmake = Value
+            Me.xSkillMakeList = Nothing
         End Set
     End Property
     Public Property Dupelist() As String
@@ -547,6 +549,8 @@
             Case "category" : Return Me.xCategory
             Case "subsection" : Return Me.xSubsection
             Case "description" : Return Me.xDescription
+            Case "more1" : Return Me.xMore1
+            Case "more2" : Return Me.xMore2
             Case Else
                 ' An unknown key is logged with its script line and read as "".
                 CLog.Log(ScriptFile, Line, "unknown property '" & propertyName & "'")
@@ -674,6 +678,9 @@
         renvoi.Type = Me.Type
         renvoi.Valeur = Me.Valeur
         renvoi.Weight = Me.Weight
+        renvoi.More1 = Me.More1
+        renvoi.More2 = Me.More2
+        renvoi.attachedEvents.AddRange(Me.attachedEvents)
         Return renvoi
     End Function
 
@@ -868,13 +875,15 @@
         Else
             Dim sID As String = ID, fItem As CItemDef, nLoop As Int32
             ' Follows the ID chain for at most five hops. At each hop, a numeric BaseID gives the
-            ' graphic; otherwise that item's own ID is followed. The cap stops a chain that loops
+            ' graphic; otherwise that item's own ID gives it when numeric, or is followed. The cap stops a chain that loops
             ' back on itself from running forever.
             Do Until nLoop >= 5
                 fItem = GetItem(sID, ScriptFile.World)
                 If fItem Is Nothing Then CLog.Log(ScriptFile, 0, "Erreur, impossible de trouvé le ID de l'item : " & BaseID & " (" & sID & " semble ne pas exister)") : Exit Sub
                 If IsNumeric(fItem.BaseID) Or fItem.IsHexaDecimal(fItem.BaseID) Then
                     DispID = CInt(HexaToNumeric(fItem.BaseID)) : Exit Sub
+                ElseIf IsNumeric(fItem.ID) Or fItem.IsHexaDecimal(fItem.ID) Then
+                    DispID = CInt(HexaToNumeric(fItem.ID)) : Exit Sub
                 Else
                     sID = fItem.ID
                 End If
