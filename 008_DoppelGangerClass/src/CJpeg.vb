@@ -31,6 +31,7 @@ Public Class CJpeg
             ' With no JPEG encoder installed, nothing is written and no error is raised.
             ImgSource.Save(dest, jgpCodecInfo, jgpEncoderParameters)
         End If
+        ImgSource.Dispose()
     End Sub
 
     ''' <summary>
@@ -78,6 +79,8 @@ Public Class CJpeg
         ' Drawing one pixel past each edge stretches the source over the full target. Anything
         ' beyond the bitmap is clipped, so a 100x50 target is drawn at 101x51.
         imggraph.DrawImage(ImgS, 0, 0, ImgD.Width + 1, ImgD.Height + 1)
+        imggraph.Dispose()
+        ImgS.Dispose()
         Return ImgD
     End Function
 
