@@ -92,7 +92,7 @@ Partial Public MustInherit Class CObjBase
                         For Each line In e.Lines
                             ' When several lines match, only the last one is rewritten; with no
                             ' match the line is appended.
-                            If InStr(line.ToLower, "color") Then
+                            If Me.IsProperty(line, "color") Then
                                 defined = True
                                 definedLine = linecounter
                             End If
