@@ -9,7 +9,7 @@ Public Class CRandObject
         line = line.Trim.ToLower
         Dim i1 As Integer = line.IndexOf("{")
         Dim i2 As Integer = line.LastIndexOf("}")
-        line = line.Substring(i1, i2).Trim
+        line = line.Substring(i1, i2 - i1).Trim
 
         Dim c As Char
         For Each c In line.ToCharArray
