@@ -55,6 +55,7 @@ Public Class CScriptFile
 
         i = FreeFile()
         FileOpen(i, FullPath.FullName, OpenMode.Input, , , -1)
+        Try
         Do Until EOF(i)
             line = LineInput(i)
             ' Line numbers start at 1 for the first line read.
@@ -401,7 +402,7 @@ Public Class CScriptFile
                             Dim df As New CDefname
                             ' The pair is built from the trimmed raw line, not from tmp, so the
                             ' name and value keep their original case.
-                            Dim nv As New CNameValue(line.Trim)
+                            Dim nv As New CNameValue(RemoveComments(line).Trim)
                             df.Name = nv.Name
                             df.Value = nv.Value
                             World.DefNames.Add(df)
@@ -409,7 +410,9 @@ Public Class CScriptFile
                     End If
             End Select
         Loop
+        Finally
         FileClose(i)
+        End Try
 
         ' Commits sections still open when the file ends without an [eof] header.
         If Not ItemDef Is Nothing Then
