@@ -13,7 +13,7 @@ Public Class CSkillMenu
         End If
 
         If Events.Count = 0 Then
-            Name = Value
+            Me.Name = Value
         End If
 
     End Sub
