@@ -125,7 +125,7 @@ Public Class CStaticBlock
                     Seek(mul1, Lookup + 1)
 
                     Dim ss As Long
-                    For ss = 0 To CLng(Length \ 7)
+                    For ss = 0 To CLng(Length \ 7) - 1
                         ReDim Preserve All(j).Items(All(j).Items.Length)
 
                         Dim k As Integer = UBound(All(j).Items)
@@ -187,7 +187,7 @@ Public Class CStaticBlock
         Seek(mul1, Lookup + 1)
 
         Dim ss As Long
-        For ss = 0 To CLng(Length \ 7)
+        For ss = 0 To CLng(Length \ 7) - 1
             ReDim Preserve ret(ret.Length)
 
             Dim k As Integer = UBound(ret)
@@ -224,7 +224,7 @@ Public Class CStaticBlock
         FileOpen(F, Environment.CurrentDirectory & "\Export\Data\remplacementID.txt", OpenMode.Output)
 
         For Each rm In RemplacementIDs
-            PrintLine(F, CInt(rm.oldID) & "->" & CInt(rm.newID))
+            PrintLine(F, CInt(rm.oldID) & "-" & CInt(rm.newID))
         Next
 
         FileClose(F)
