@@ -66,9 +66,11 @@ Public Class CVerdata
     End Sub
 
     Public Sub SaveAs(ByVal oldpath As String, ByVal newpath As String)
+        If oldpath <> newpath Then IO.File.Copy(oldpath, newpath, True)
         Dim xFileID As Integer = FreeFile()
         FileOpen(xFileID, newpath, OpenMode.Binary)
-        FileGet(xFileID, xEntriesCount)
+        xEntriesCount = VerdataData.Length
+        FilePut(xFileID, xEntriesCount)
         For Each entry As TVerdataInfo In VerdataData
             FilePut(xFileID, entry)
         Next
