@@ -110,6 +110,7 @@ Public Class CWorld
 
         FileNum = FreeFile()
         FileOpen(FileNum, path, OpenMode.Input)
+        Try
 
 
         While Not EOF(FileNum)
@@ -194,9 +195,11 @@ Public Class CWorld
             End If
         End While
 
+        Finally
         Dim Files(0) As Integer
         Files(0) = FileNum
         FileClose(Files)
+        End Try
 
     End Sub
 
