@@ -20,6 +20,7 @@ Public Class CWorldSave
 
         FileHadle = FreeFile()
         FileOpen(FileHadle, FilePath, OpenMode.Input)
+        Try
         Do While Not EOF(FileHadle)
             ' Double quotes are stripped from every line before parsing, including the values
             ' passed to r_WriteVal.
@@ -92,7 +93,9 @@ Public Class CWorldSave
 
             End If
         Loop
-        FileClose(FileHadle)
+        Finally
+            FileClose(FileHadle)
+        End Try
         ' The last object has no header after it, so it is stored here.
         If Not WorldItem Is Nothing Then
             Me.CWorldItemArray.Add(WorldItem)
