@@ -19,6 +19,7 @@ Public Class CBodyDef
 
         file = FreeFile()
         FileOpen(file, path, OpenMode.Input)
+        Try
         Do While Not EOF(file)
 
             ligne = LineInput(file).Trim
@@ -41,7 +42,9 @@ Public Class CBodyDef
             End If
 
         Loop
-        FileClose(file)
+        Finally
+            FileClose(file)
+        End Try
     End Sub
 
     Public Sub SaveAs(ByVal path As String)
@@ -314,7 +317,7 @@ Public Class CChardef
     Private xMoveRate As String
 
     Public Sub Fix()
-        Dim e As CEvent = Me.GetEvent("@Create")
+        Dim e As CEvent = Me.GetEvent("@create")
 
         Dim counter As Integer
         Dim foundTagIndex As Integer = -1
@@ -335,7 +338,9 @@ Public Class CChardef
                 counter += 1
             Next
             If foundTagIndex >= 0 Then
-                e.Lines.RemoveAt(foundTagIndex)
+                For I As Integer = foundTagIndex To 0 Step -1
+                    If Microsoft.VisualBasic.Left(CStr(e.Lines(I)).ToLower.Trim, 3) = "tag" Then e.Lines.RemoveAt(I)
+                Next
             End If
 
         End If
@@ -438,7 +443,7 @@ Public Class CChardef
                 For Each line In e.Lines
                     line2 = line.ToLower.Trim
                     If Microsoft.VisualBasic.Left(line2, 5) = "color" Then
-                        Return GetValueAfter("color", line)
+                        Continue For
                     ElseIf Microsoft.VisualBasic.Left(line2, 3) = "npc" Then
                         Return GetValueAfter("npc", line)
                     End If
