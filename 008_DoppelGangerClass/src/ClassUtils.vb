@@ -43,6 +43,7 @@ Public Class CScriptObj
 
         Public ReadOnly Property ParamCount() As Integer
             Get
+                If Params Is Nothing Then Return 0
                 Return Params.Length
             End Get
         End Property
@@ -380,6 +381,7 @@ FuncError:
 
     Public Function LastNameOfLine(ByVal line As String) As String
         Dim pos As Integer = line.LastIndexOf(" ")
+        If pos < 0 Then pos = 0
         ' The result starts with the space itself. If a quote follows, only the text after the
         ' last quote is kept.
         line = line.Substring(pos)
