@@ -88,16 +88,17 @@ Public Class Service1
     End Function
 
     <WebMethod()> Public Function SetPassword(ByVal login As String, ByVal md5pass As String) As Boolean
+        Dim filenum As Integer = 0
         Try
             If Not IsSingleLine(login) OrElse Not IsSingleLine(md5pass) Then Return False
             Dim path As String = ConfigurationManager.AppSettings("dir")
-            Dim filenum As Integer = FreeFile()
+            filenum = FreeFile()
             FileOpen(filenum, path & "\Accounts\sphereacct.scp", OpenMode.Append)
             PrintLine(filenum, "[" & login & "]")
             PrintLine(filenum, "PASSWORD=" & md5pass.ToLower())
             FileClose(filenum)
         Catch ex As Exception
-
+            If filenum <> 0 Then FileClose(filenum)
             Return False
         End Try
 
@@ -108,18 +109,20 @@ Public Class Service1
         If Not IsSingleLine(login) OrElse Not IsSingleLine(md5pass) Then
             Throw New ArgumentException("Nom de compte ou mot de passe invalide.")
         End If
+        Dim filenum As Integer = 0
         Try
             Dim path As String = ConfigurationManager.AppSettings("dir")
-            Dim filenum As Integer = FreeFile()
+            filenum = FreeFile()
             FileOpen(filenum, path & "\Accounts\sphereacct.scp", OpenMode.Append)
             PrintLine(filenum, "[" & login & "]")
             PrintLine(filenum, "PASSWORD=" & md5pass.ToLower())
             If plevel > 1 Then PrintLine(filenum, "PLEVEL=" & plevel)
-            FileClose(filenum)
         Catch ex As System.IO.IOException
             Throw New Exception("Erreur d'écriture sur les comptes.")
         Catch ex As UnauthorizedAccessException
             Throw New Exception("Problème d'autorisation sur le disque.")
+        Finally
+            If filenum <> 0 Then FileClose(filenum)
         End Try
 
     End Sub
@@ -127,10 +130,11 @@ Public Class Service1
 
     <WebMethod()> Public Function SetAccountState(ByVal login As String, ByVal isblocked As Boolean, ByVal isjailed As Boolean, _
         ByVal plevel As Integer) As Boolean
+        Dim filenum As Integer = 0
         Try
             If Not IsSingleLine(login) Then Return False
             Dim path As String = ConfigurationManager.AppSettings("dir")
-            Dim filenum As Integer = FreeFile()
+            filenum = FreeFile()
             FileOpen(filenum, path & "\Accounts\sphereacct.scp", OpenMode.Append)
             PrintLine(filenum, "[" & login & "]")
 
@@ -150,7 +154,7 @@ Public Class Service1
 
             FileClose(filenum)
         Catch ex As Exception
-
+            If filenum <> 0 Then FileClose(filenum)
             Return False
 
         End Try
@@ -159,7 +163,7 @@ Public Class Service1
 
     ' Une valeur écrite dans le fichier de comptes doit tenir sur une seule ligne
     Private Function IsSingleLine(ByVal value As String) As Boolean
-        Return value Is Nothing OrElse value.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf}) < 0
+        Return value IsNot Nothing AndAlso value.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf}) < 0
     End Function
 
     ' Proc d'erreur
