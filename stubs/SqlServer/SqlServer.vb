@@ -3,7 +3,7 @@
 ' System.Data.SqlClient uses: pre-login, login with any user and password, SQL batches, RPC calls
 ' of sp_executesql with parameters and of stored procedures by name, result sets, row counts and
 ' errors. The data is kept in SQLite (Mono.Data.Sqlite); the T-SQL forms SQLite lacks and the
-' project sends are rewritten: SELECT TOP n, ISNULL(a, b), DELETE without FROM, GETDATE(),
+' project sends are rewritten: SELECT TOP n, ISNULL(a, b), SCOPE_IDENTITY(), DELETE without FROM, GETDATE(),
 ' IDENTITY(1,1) (the table's key), dbo. prefixes, N'...' literals, (max) lengths, CLUSTERED and
 ' ON [PRIMARY], CREATE PROCEDURE name [@p type, ...] AS ... (kept in the table
 ' sqlserver_procedures) and EXEC name [args]; text columns compare case-insensitively.
@@ -681,6 +681,7 @@ Module Program
                 If tableLevel AndAlso o(LastSig(o)) = "," Then o.RemoveRange(LastSig(o), o.Count - LastSig(o))
             Else
                 If u = "ISNULL" AndAlso nu = "(" Then t = "ifnull"
+                If u = "SCOPE_IDENTITY" AndAlso nu = "(" Then t = "last_insert_rowid"
                 If u = "DELETE" AndAlso nu <> "FROM" AndAlso NextSig(o, -1) < 0 Then t &= " FROM"
                 If t.StartsWith("@") AndAlso Not t.StartsWith("@@") Then
                     t = t.ToLowerInvariant()
