@@ -165,7 +165,7 @@ Public Class CUltimaOnlineClient
         Dim idxfile As New FileInfo(sourceidx)
 
         Dim strmmul As New FileStream(sourcemul, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-        Dim strmmul2 As New FileStream(sourcemul & "_2", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+        Dim strmmul2 As New FileStream(sourcemul & "_2", FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
 
         'idxFile operations
         Dim strmIDX As New FileStream(sourceidx, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)

@@ -30,7 +30,7 @@ Namespace UltimaOnline
         Public Sub ReplaceAllTileID(ByVal SourceMulFile As System.IO.FileInfo, ByVal NewMulFile As System.IO.FileInfo)
 
             Dim fsInput As System.IO.FileStream = New System.IO.FileStream(SourceMulFile.FullName, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim fsOutput As System.IO.FileStream = New System.IO.FileStream(NewMulFile.FullName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
+            Dim fsOutput As System.IO.FileStream = New System.IO.FileStream(NewMulFile.FullName, IO.FileMode.Create, IO.FileAccess.Write)
 
             Dim Reader As BinaryReader = New BinaryReader(fsInput)
             Dim Writer As BinaryWriter = New BinaryWriter(fsOutput)
@@ -110,7 +110,7 @@ Namespace UltimaOnline
 
         Public Sub SaveAs(ByVal File As System.IO.FileInfo)
 
-            Dim fs As System.IO.FileStream = New System.IO.FileStream(File.FullName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.Write)
+            Dim fs As System.IO.FileStream = New System.IO.FileStream(File.FullName, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
             Dim tw As BinaryWriter = New BinaryWriter(fs)
             Dim i As Integer
             Dim j As Integer
@@ -403,7 +403,7 @@ Namespace UltimaOnline
             For Each Block As CVerdataEntry In VerdataData
                 If Block.Lookup <> -1 Then Dim Data() As Byte = Block.GetData
             Next
-            Dim fs As System.IO.FileStream = New System.IO.FileStream(NewFile.FullName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.Write)
+            Dim fs As System.IO.FileStream = New System.IO.FileStream(NewFile.FullName, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
             Dim ms As BinaryWriter = New BinaryWriter(fs)
 
             Dim VerdataCount As Integer = 0
