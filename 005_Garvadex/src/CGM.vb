@@ -180,7 +180,7 @@ Public Class CGM
         Dim xGM As CGM = Nothing
         Dim dta As DataSet = New DataSet
         Dim CnGarvadex As New CBaseClass
-        Dim daGarvadex As New SqlDataAdapter(SQL_SELECT & " WHERE NickName like @NickName", CnGarvadex.CnGarvadex)
+        Dim daGarvadex As New SqlDataAdapter(SQL_SELECT & " WHERE NickName = @NickName", CnGarvadex.CnGarvadex)
         daGarvadex.SelectCommand.Parameters.AddWithValue("@NickName", NickName)
         daGarvadex.Fill(dta)
         For Each r As DataRow In dta.Tables(0).Rows

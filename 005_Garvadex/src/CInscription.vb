@@ -304,7 +304,7 @@ Public Class CInscription
         Dim result As CInscription = Nothing
         Dim cnC As New CBaseClass
         Dim dsTmp As New DataSet
-        Dim daTmp As New SqlDataAdapter(SQL_SELECT & " WHERE [Email] LIKE @Email", cnC.CnGarvadex)
+        Dim daTmp As New SqlDataAdapter(SQL_SELECT & " WHERE [Email] = @Email", cnC.CnGarvadex)
         daTmp.SelectCommand.Parameters.AddWithValue("@Email", Email)
         daTmp.Fill(dsTmp)
 

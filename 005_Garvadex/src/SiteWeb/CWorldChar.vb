@@ -94,13 +94,12 @@ Public Class CWorldChar
     End Function
 
     ''' <summary>
-    ''' LIKE makes % and _ in Account act as wildcards. Skills, SkillsName and Tags stay at their
-    ''' defaults. No match returns an empty array.
+    ''' Skills, SkillsName and Tags stay at their defaults. No match returns an empty array.
     ''' </summary>
     Public Shared Function GetCharsFromAccount(ByVal Account As String) As CWorldChar()
         Dim Chars(-1) As CWorldChar
         Dim Base As New CBaseClass
-        Dim Command As New SqlClient.SqlCommand("SELECT ID, UID, Account, Color, P, Title, OStr, OInt, ODex, Str, Int, Dex, Name, Race from WorldChar WHERE Account like @Account", Base.CnGarvadex)
+        Dim Command As New SqlClient.SqlCommand("SELECT ID, UID, Account, Color, P, Title, OStr, OInt, ODex, Str, Int, Dex, Name, Race from WorldChar WHERE Account = @Account", Base.CnGarvadex)
         Command.Parameters.AddWithValue("@Account", Account)
         Base.CnGarvadex.Open()
         Dim Reader As SqlClient.SqlDataReader = Nothing
