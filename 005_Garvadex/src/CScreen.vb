@@ -419,13 +419,9 @@ Public Class CScreen
         CmdInsertImage.Connection = BaseGarvadex.CnGarvadex
         BaseGarvadex.CnGarvadex.Open()
 
-        CmdInsertImage.CommandText = "INSERT INTO IMAGES ([Desc], poster) VALUES (@Desc, @poster)"
+        CmdInsertImage.CommandText = "INSERT INTO IMAGES ([Desc], poster) VALUES (@Desc, @poster); SELECT CAST(SCOPE_IDENTITY() AS int)"
         CmdInsertImage.Parameters.AddWithValue("@Desc", desc)
         CmdInsertImage.Parameters.AddWithValue("@poster", poster.Trim)
-        CmdInsertImage.ExecuteNonQuery()
-
-        CmdInsertImage.CommandText = "SELECT MAX([ID]) FROM IMAGES"
-        CmdInsertImage.Parameters.Clear()
 
         Insert = CmdInsertImage.ExecuteScalar
         BaseGarvadex.CnGarvadex.Close()
