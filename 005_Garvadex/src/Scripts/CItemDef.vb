@@ -399,6 +399,7 @@ Public Class CItemDef : Inherits CObjBase
         End Get
         Set(ByVal Value As String)
             xSkillmake = Value
+            xSkillMakeList = Nothing
         End Set
     End Property
 
