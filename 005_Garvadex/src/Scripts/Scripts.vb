@@ -50,10 +50,11 @@ Namespace Scripts
         End Property
 
         ''' <summary>
-        ''' Needs Params, which only the line constructor sets.
+        ''' Params is set only by the line constructor; without it the count is 0.
         ''' </summary>
         Public ReadOnly Property ParamCount() As Integer
             Get
+                If Params Is Nothing Then Return 0
                 Return Me.Params.Length
             End Get
         End Property
