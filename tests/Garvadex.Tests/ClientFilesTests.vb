@@ -130,9 +130,11 @@ Public Class ClientFilesTests
         NewClient(Client)
         ' Block 1's statics come before block 0's in statics0.mul.
         Map(Client, 3, (1, Rec(&H100, 1, 1, 5).Concat(Rec(&H101, 2, 2, -3)).ToArray, 0), (0, Rec(&H200, 0, 0, 7), 0))
+        ' A longer index left by an earlier run is rewritten to its new length.
+        Dim export As String = Directory.CreateDirectory(Path.Combine(Client, "Export")).FullName
+        File.WriteAllBytes(Path.Combine(export, "staidx0.mul"), New Byte(896 * 512 * 12 + 99) {})
         StartServer(Repo.Combine("stubs/shard")).ExpandMap()
 
-        Dim export As String = Path.Combine(Client, "Export")
         Assert.Equal(File.ReadAllBytes(Path.Combine(Client, "map0.mul")), File.ReadAllBytes(Path.Combine(export, "map0.mul")))
         Assert.Equal(896 * 512 * 12, New FileInfo(Path.Combine(export, "staidx0.mul")).Length)
         Assert.Equal(Rec(&H200, 0, 0, 7), Entry(export, "staidx0.mul", "statics0.mul", 0))

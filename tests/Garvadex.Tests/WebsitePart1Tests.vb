@@ -314,6 +314,9 @@ Public Class WebsitePart1Tests
         Assert.Equal(gm.Index, CGM.GetFromLogin(gm.Login).Index)
         Assert.Equal("Nickm" & Id, CGM.GetNickName(gm.Index))
         Assert.True(CGM.CompteExiste(gm.Login))
+        ' An underscore in a login is a plain character.
+        Assert.False(CGM.CompteExiste(gm.Login.Replace("GM", "G_")))
+        Assert.Null(CGM.GetFromLogin(gm.Login.Replace("GM", "G_")))
         Assert.Contains(CGM.GetActiveGMs(), Function(g) g.Index = gm.Index)
         Dim shown As CGmDisplay = DirectCast(CGmDisplay.GetGMs(), CGmDisplay()).First(Function(d) d.GmID = gm.Index)
         Assert.Equal("Gardienne" & Id & " Nickm" & Id, shown.FullName)

@@ -156,6 +156,8 @@ Public Class WebsitePart2Tests
         msg.Save("gm")
         Dim latest As SiteWeb.CMainMessage = SiteWeb.CMainMessage.GetLastest()
         Assert.Equal({"Bienvenue " & U, "Texte"}, {latest.csubject, latest.ctext})
+        ' The saved message knows its row, so saving it again updates that row.
+        Assert.Equal(latest.cmsgid, msg.cmsgid)
         Assert.Equal(Date.MinValue, latest.ddateupdated)
         Call New SiteWeb.CMainMessage With {.csubject = "Off " & U, .bdisabled = True}.Save("gm")
         Assert.Equal(latest.cmsgid, SiteWeb.CMainMessage.GetLastest().cmsgid)
