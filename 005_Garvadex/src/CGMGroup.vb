@@ -169,7 +169,7 @@ Public Class CGMGroup
     Public Shared Function GetGroupName(ByVal ID As Integer) As String
         Dim GarvadexObj As New CBaseClass
         Dim cmd As SqlCommand
-        Dim rd As SqlDataReader
+        Dim rd As SqlDataReader = Nothing
         Dim Name As String = ""
         cmd = New SqlCommand
         cmd.CommandText = "SELECT TeamType_NomM, TeamType_NomF " & _
@@ -179,14 +179,11 @@ Public Class CGMGroup
         cmd.Connection.Open()
         Try
             rd = cmd.ExecuteReader()
-            Try
-                While rd.Read
-                    Name = rd.Item("TeamType_NomM") & ", " & rd.Item("TeamType_NomF")
-                End While
-            Finally
-                rd.Close()
-            End Try
+            While rd.Read
+                Name = rd.Item("TeamType_NomM") & ", " & rd.Item("TeamType_NomF")
+            End While
         Finally
+            If rd IsNot Nothing Then rd.Close()
             cmd.Connection.Close()
         End Try
         Return Name
@@ -207,22 +204,20 @@ Public Class CGMGroup
                              GarvadexObj.CnGarvadex)
         cmd.Parameters.AddWithValue("@FK_TeamType", PK_TeamType)
         cmd.Connection.Open()
+        Dim rd As SqlDataReader = Nothing
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader()
-            Try
-                While rd.Read()
-                    Dim Desc As S_GMDescription
-                    Desc.ID = rd(0)
-                    Desc.Desc = rd(1)
-                    ' Grows the array by one per row: length 2 becomes 3 and the new last slot takes the
-                    ' row.
-                    ReDim Preserve arr(arr.Length)
-                    arr(UBound(arr)) = Desc
-                End While
-            Finally
-                rd.Close()
-            End Try
+            rd = cmd.ExecuteReader()
+            While rd.Read()
+                Dim Desc As S_GMDescription
+                Desc.ID = rd(0)
+                Desc.Desc = rd(1)
+                ' Grows the array by one per row: length 2 becomes 3 and the new last slot takes the
+                ' row.
+                ReDim Preserve arr(arr.Length)
+                arr(UBound(arr)) = Desc
+            End While
         Finally
+            If rd IsNot Nothing Then rd.Close()
             cmd.Connection.Close()
         End Try
         Return arr

@@ -142,7 +142,6 @@ Public Class CSphereAccount
                     sqlcmd.ExecuteNonQuery()
                 End If
             End If
-            sqlcmd.Connection.Close()
         Catch ex As Exception
             Dim Mail As New CMail()
             Mail.Send("admin@mail.example", "Erreur refresh insc #4", "Erreur sur serveur " & S.Url & ".<br />" & ex.ToString, True)
