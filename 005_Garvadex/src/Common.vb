@@ -233,9 +233,9 @@ Module Common
     Public Function LastNameOfLine(ByVal line As String) As String
         Dim index As Integer
         ' The kept text starts at the last space, so it keeps that space when no apostrophe
-        ' follows.
+        ' follows. A line without a space is kept whole.
         index = line.LastIndexOf(" ")
-        line = line.Substring(index)
+        If index >= 0 Then line = line.Substring(index)
         index = 0
         If (InStr(line, "'") <> 0) Then
             index = line.LastIndexOf("'")

@@ -52,6 +52,18 @@ Public Class ScriptRulesTests
     End Sub
 
     <Fact>
+    Public Sub OreExportTakesAnIngotNamedInOneWord()
+        Dim shard As String = Repo.NewFolder()
+        My.Computer.FileSystem.CopyDirectory(Repo.Combine("stubs/shard"), shard)
+        Dim sample As String = Path.Combine(shard, "scripts", "sample_items.scp")
+        IO.File.WriteAllText(sample, IO.File.ReadAllText(sample).Replace("[EOF]", "[ITEMDEF i_ingot_bronze]" & vbLf & "ID=i_ingot_iron" & vbLf & "NAME=Bronze" & vbLf & "TYPE=t_ingot" & vbLf & "TAG.Defense=110" & vbLf & vbLf & "[EOF]"))
+        Dim server As CServer = StartServer(shard)
+        Directory.CreateDirectory(Path.Combine("Export", "Export Items Ore"))
+        server.ExportOreItems()
+        Assert.Contains("[ItemDef i_platemail_chest_bronze]", IO.File.ReadAllText(Path.Combine("Export", "Export Items Ore", "Garvadex_item_misc_ore.scp")))
+    End Sub
+
+    <Fact>
     Public Sub WorldSaveWithoutEndMarkerKeepsItsLastContainedItem()
         Dim file As String = Path.Combine(Repo.NewFolder(), "sphereworld.scp")
         IO.File.WriteAllLines(file, {"[WORLDITEM i_backpack]", "SERIAL=040000001", "[WI i_ingot_iron]", "SERIAL=040000002", "CONT=040000001"})
