@@ -311,6 +311,7 @@ Public Class LanreZaTests
         Chevalier.SetFaculte(20, 0)
         Assert.Equal({0, 0}, {Chevalier.GetFacultes(20), Paladin.GetFacultes(20)})
         Chevalier.Save("")
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM facclass WHERE classid = 3 AND facid = 20"))
         Assert.Equal("650 3", Sql("SELECT CONCAT((SELECT value FROM skillclass WHERE classuid = 3 AND skilluid = 5), ' ', (SELECT lvl FROM facclass WHERE classid = 3 AND facid = 10))"))
     End Sub
 End Class

@@ -110,6 +110,7 @@ Public Class CClass
                 If f.FacultesID = facid Then
                     If f.FacNiveau < niveau Then
                         f.FacNiveau = niveau
+                        f.ToDelete = False
                         xIsSaved = False
                     End If
                     ok = True
@@ -125,8 +126,9 @@ Public Class CClass
             Dim newfac As New List(Of Facultes.CFacultesValue)
             For Each f As Facultes.CFacultesValue In Facultes
                 ' While rebuilding the list, this also drops any other entry whose level is zero
-                ' or below.
-                If f.FacultesID <> facid And f.FacNiveau > 0 Then newfac.Add(f)
+                ' or below. The removed feat stays, at level zero and marked, so Save deletes its row.
+                If f.FacultesID = facid Then f.FacNiveau = 0 : f.ToDelete = True
+                If f.FacNiveau > 0 Or f.ToDelete Then newfac.Add(f)
             Next
             xFacultes = newfac.ToArray()
             xIsSaved = False
