@@ -233,6 +233,16 @@ Public Class ClientFilesTests
     End Sub
 
     <Fact>
+    Public Sub RadarColSavesUnreadColoursAndReachesHighIds()
+        Radarcol(NewClient(Client, False), (&H9001, &H123S))
+        Dim radar As CRadarCol = New CUltimaOnlineClient(New DirectoryInfo(Client)).RadarCol
+        Dim copy As String = Path.Combine(Work, "radarcol.copy")
+        radar.SaveAs(New FileInfo(copy))
+        Assert.Equal(File.ReadAllBytes(Path.Combine(Client, "radarcol.mul")), File.ReadAllBytes(copy))
+        Assert.Equal(&H123S, radar.GetColor(&H9001))
+    End Sub
+
+    <Fact>
     Public Sub FreeIdsLeaveOutArtGumpsAndVerdata()
         NewClient(Client, False)
         Indexed(Client, "artidx.mul", "art.mul", &H8000, (&H4001, Art(1), 0), (&H4002, Art(2), 0))

@@ -23,10 +23,9 @@ Namespace UltimaOnline
             fs.Close()
         End Sub
         ''' <summary>
-        ''' ItemID is a Short, so only indexes 0 to 32767 of the 65536-entry array can be reached
-        ''' through this property. A negative ID throws IndexOutOfRangeException.
+        ''' ItemID reaches all 65536 entries. A negative ID throws IndexOutOfRangeException.
         ''' </summary>
-        Default Public Property Colors(ItemID As Short) As Short
+        Default Public Property Colors(ItemID As Integer) As Short
             Set(ByVal value As Short)
                 If xColors Is Nothing Then LoadColors()
                 xColors(ItemID) = value
@@ -49,10 +48,6 @@ Namespace UltimaOnline
         Public Sub New(UltimaOnlineClient As CUltimaOnlineClient)
             Me.New(New System.IO.FileInfo(UltimaOnlineClient.Path.FullName & "\" & "radarcol.mul"))
         End Sub
-        ''' <summary>
-        ''' The Integer ID is converted to the Short parameter of Colors, so an ID above 32767 fails
-        ''' that conversion.
-        ''' </summary>
         Public Sub SetColor(ItemID As Integer, Color As Short)
             Colors(ItemID) = Color
         End Sub
@@ -66,6 +61,7 @@ Namespace UltimaOnline
             SaveAs(xFile)
         End Sub
         Public Sub SaveAs(Fch As System.IO.FileInfo)
+            If xColors Is Nothing Then LoadColors()
             ' OpenOrCreate does not truncate, so if the target is already longer than 131,072
             ' bytes, its bytes past that point stay as they were.
             Dim fs As New System.IO.FileStream(Fch.FullName, System.IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.Write)
