@@ -224,6 +224,11 @@ Public Class ClientFilesTests
         ClientFiles.Verdata(NewClient(Client, False), (4, &H7001, {1, 2, 3}, 0))
         Dim v As New CVerdata(New CUltimaOnlineClient(New DirectoryInfo(Client)))
         v.AddEntry(New CVerdata(New CUltimaOnlineClient(New DirectoryInfo(other))).VerdataData(0))
+        ' The added entry is patched from its own file.
+        Indexed(Client, "artidx.mul", "art.mul", &H8000)
+        Indexed(Client, "gumpidx.mul", "gumpart.mul", 10)
+        v.PatchVerdata(Client)
+        Assert.Equal(New Byte() {4, 5}, Entry(Client, "gumpidx.mul", "gumpart.mul", 9))
         v.SaveAs(v.File)
 
         Dim back As New CVerdata(New CUltimaOnlineClient(New DirectoryInfo(Client)))

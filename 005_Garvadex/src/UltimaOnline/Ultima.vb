@@ -551,9 +551,8 @@ Namespace UltimaOnline
                     ' The block is appended at the end of the data file and the index is pointed
                     ' at it. The old data stays in place, so every run grows the file again.
                     fsUO.Seek(0, SeekOrigin.End)
-                    fs.Seek(Entry.Lookup, SeekOrigin.Begin)
-
-                    Dim Data() As Byte = tr.ReadBytes(Entry.Length)
+                    ' The block comes from the entry's own file, where its Lookup points.
+                    Dim Data() As Byte = Entry.GetData
 
                     ' The position is taken after the seek to the end and before the data is
                     ' written, so it is the offset where the new data starts.
