@@ -1144,8 +1144,9 @@ Public Class CServer
         Dim bu As CStaticBlock.CRemplacementID
         For Each bu In st.RemplacementIDs
             ' Replacements run one after another over the whole text, so each pattern sees the
-            ' output of the earlier ones. The order of RemplacementIDs therefore matters.
-            texte = Regex.Replace(texte, CScriptObj.NumericToHexa(bu.oldID), CScriptObj.NumericToHexa(bu.newID), RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+            ' output of the earlier ones. The order of RemplacementIDs therefore matters. Only
+            ' whole IDs are replaced.
+            texte = Regex.Replace(texte, "\b" & CScriptObj.NumericToHexa(bu.oldID) & "\b", CScriptObj.NumericToHexa(bu.newID), RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
         Next
 
@@ -1359,7 +1360,7 @@ Public Class CServer
                 End If
 
                 If Not item.Dupelist Is Nothing Then
-                    item.Dupelist = Regex.Replace(item.Dupelist, NumericToHexa(remp.oldID), NumericToHexa(remp.newID), RegexOptions.IgnoreCase)
+                    item.Dupelist = Regex.Replace(item.Dupelist, "\b" & NumericToHexa(remp.oldID) & "\b", NumericToHexa(remp.newID), RegexOptions.IgnoreCase)
                 End If
 
 

@@ -62,9 +62,11 @@ Public Class ClientFilesTests
         My.Computer.FileSystem.CopyDirectory(Repo.Combine("stubs/shard"), shard)
         ' Only whole IDs move, and *_defs scripts are passed over.
         Dim sample As String = Path.Combine(shard, "scripts", "sample_items.scp")
-        File.WriteAllText(sample, File.ReadAllText(sample).Replace("[EOF]", "[DEFNAME ids]" & vbLf & "d_longer 013b90" & vbLf & vbLf & "[EOF]"))
+        File.WriteAllText(sample, File.ReadAllText(sample).Replace("[EOF]", "[DEFNAME ids]" & vbLf & "d_longer 013b90" & vbLf & vbLf & "[ITEMDEF i_dupes]" & vbLf & "ID=01766" & vbLf & "DUPELIST=013b9,013b90" & vbLf & vbLf & "[EOF]"))
         File.WriteAllText(Path.Combine(shard, "scripts", "more_defs.scp"), "[DEFNAME more]" & vbLf & "d_sword 013b9" & vbLf & "[EOF]" & vbLf)
-        StartServer(shard).InitVerdataExport()
+        Dim server As CServer = StartServer(shard)
+        server.InitVerdataExport()
+        Assert.Equal("03000,013b90", CItemDef.GetItem("i_dupes", server.World).Dupelist)
 
         Dim export As String = Path.Combine(Work, "Export")
         Dim v = ReadVerdata(Path.Combine(export, "Verdata.mul"))

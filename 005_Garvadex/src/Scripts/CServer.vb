@@ -1179,9 +1179,9 @@ Public Class CServer
 
                 'Correct Dupelist
                 If Not currentItem.Dupelist Is Nothing Then
-                    ' Dupelist is rewritten by regex on the hex text, so every occurrence of the
-                    ' old hex string in the list is replaced.
-                    currentItem.Dupelist = System.Text.RegularExpressions.Regex.Replace(currentItem.Dupelist, NumericToHexa(remp.oldID), NumericToHexa(remp.newID), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    ' Dupelist is rewritten by regex on the hex text, so every whole old ID in the
+                    ' list is replaced.
+                    currentItem.Dupelist = System.Text.RegularExpressions.Regex.Replace(currentItem.Dupelist, "\b" & NumericToHexa(remp.oldID) & "\b", NumericToHexa(remp.newID), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 End If
             Next
         Next
