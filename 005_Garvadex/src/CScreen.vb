@@ -164,6 +164,7 @@ Public Class CScreen
         Dim idImage As Integer
 
         Dim cRand As New Random
+        If ArScreens.Count = 0 Then Return Nothing
         idImage = ArScreens(cRand.Next(0, ArScreens.Count))
         Dim BaseGarvadex As New CBaseClass
         BaseGarvadex.CnGarvadex.Open()
@@ -335,7 +336,7 @@ Public Class CScreen
         BaseGarvadex.CnGarvadex.Open()
 
         CmdGetLastID.CommandText = _
-                      "select id, [desc], accept, DatePosted, poster, total_post from images group by images.id, images.[desc], images.accept, images.datePosted, images.poster, images.total_post having [id] = max([id]) and Accept = 1"
+                      "select id, [desc], accept, DatePosted, poster, total_post from images group by images.id, images.[desc], images.accept, images.datePosted, images.poster, images.total_post having [id] = max([id]) and Accept = 1 order by id"
         Dim reader As SqlDataReader = CmdGetLastID.ExecuteReader()
 
         While reader.Read()

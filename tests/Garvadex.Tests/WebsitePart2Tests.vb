@@ -63,6 +63,7 @@ Public Class WebsitePart2Tests
         Try
             Dim ids As List(Of Integer) = Enumerable.Range(1, 17).Select(Function(i) CScreen.Insert("Vue " & i & " " & U, "Miratix")).ToList()
             Assert.Empty(CScreen.GetRandImages(3))
+            Assert.Null(CScreen.GetRandImage())
             Dim unseen As Integer = CScreen.GetNotAcceptedImagesCount()
             CScreen.AcceptImage(ids(0))
             CScreen.AcceptImage(ids(1))
