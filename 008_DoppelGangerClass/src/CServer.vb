@@ -1171,7 +1171,7 @@ Public Class CServer
                     Do While CScriptObj.RemoveComments(events.Lines.Item(i)).Trim() = ""
                         events.Lines.RemoveAt(i)
                         i -= 1
-                        If i = 0 Then Exit Do
+                        If i < 0 Then Exit Do
                     Loop
                 End If
             Next
@@ -1188,7 +1188,7 @@ Public Class CServer
                     Do While CScriptObj.RemoveComments(events2.Lines.Item(i)).Trim() = ""
                         events2.Lines.RemoveAt(i)
                         i -= 1
-                        If i = 0 Then Exit Do
+                        If i < 0 Then Exit Do
                     Loop
                 End If
             Next
