@@ -33,10 +33,11 @@ Public Class CServer
         Dim regKey As RegistryKey
         Dim xString As String
 
-        ' The key is opened read-only. The value's default applies only when the key exists but
-        ' has no StartExePath.
+        ' The key is opened read-only. The default, in the same form as StartExePath, applies when
+        ' the key or the value is absent.
         regKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Origin Worlds Online\Ultima Online\1.0", False)
-        xString = CStr(regKey.GetValue("StartExePath", "C:\Ultima Online 2d"))
+        xString = "C:\Ultima Online 2d\uo.exe"
+        If regKey IsNot Nothing Then xString = CStr(regKey.GetValue("StartExePath", xString))
         ' Drops the last seven characters of the stored start path to leave its folder. The empty
         ' check matters because Left with a negative length throws.
         If xString <> "" Then xString = Left(xString, Len(xString) - 7)

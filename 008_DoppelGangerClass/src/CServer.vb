@@ -103,9 +103,10 @@ Public Class CServer
     Public Shared Function GetUODir() As String
         Dim path As String
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Origin Worlds Online\Ultima Online\1.0", False)
-        path = CStr(key.GetValue("StartExePath", "C:\Ultima Online 2d"))
-        ' The last 7 characters of StartExePath are always dropped, including from the fallback
-        ' value. OpenSubKey returns Nothing when the key is absent, and GetValue then throws.
+        path = "C:\Ultima Online 2d\uo.exe"
+        If key IsNot Nothing Then path = CStr(key.GetValue("StartExePath", path))
+        ' The last 7 characters ("\uo.exe") of StartExePath are dropped. The fallback, used when
+        ' the key or the value is absent, has them too.
         If path <> "" Then path = Left(path, Len(path) - 7)
         Return path
     End Function
