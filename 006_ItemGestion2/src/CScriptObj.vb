@@ -116,7 +116,7 @@ Public Class CScriptObj
         ElseIf op = "|" Then
             Return CLng(nb1) Or CLng(nb2)
         ElseIf op = "&~" Then
-            Return CLng(nb1) And CLng(nb2)
+            Return CLng(nb1) And Not CLng(nb2)
         Else
             DEBUG_ERR(" in CValue.Operator() Description : Unknown Operator")
         End If

@@ -229,8 +229,8 @@ Public Class CScriptObj
             Case "+" : Operation = nb1 & nb2
             Case "-" : Operation = CDbl(nb1) - CDbl(nb2)
             Case "|" : Operation = CLng(nb1) Or CLng(nb2)
-            ' This applies And to both values as given: 12 &~ 10 gives 8.
-            Case "&~" : Operation = CLng(nb1) And CLng(nb2)
+            ' This clears the bits of the second value from the first: 12 &~ 10 gives 4.
+            Case "&~" : Operation = CLng(nb1) And Not CLng(nb2)
             Case Else : Operation = ""
         End Select
         Exit Function
