@@ -543,7 +543,6 @@ Namespace UltimaOnline
 
                     Dim TWIDX As BinaryWriter = New BinaryWriter(fsUOIDX)
                     Dim TW As BinaryWriter = New BinaryWriter(fsUO)
-                    Dim tr As BinaryReader = New BinaryReader(fs)
 
                     ' Each index record is 12 bytes (offset, length and extra as Int32), so entry
                     ' N's record starts at N × 12.
